@@ -28,25 +28,25 @@ Public Class BiFileMathDlg
         Bitsy.SetCursorPos(x, y)
 
         '       This is very dubious logic
-        If ourFile1DataType = 0 Then ourFile1DataType = SpectraType.Raw
-        If ourFile2DataType = 0 Then ourFile2DataType = SpectraType.Raw
+        If ourFile1DataType = 0 Then ourFile1DataType = gkRawSpectra
+        If ourFile2DataType = 0 Then ourFile2DataType = gkRawSpectra
 
         ' If the stored type matches none of these cases, no radio button in the group is checked.
         Select Case ourFile1DataType
-            Case SpectraType.Raw
+            Case gkRawSpectra
                 rbFile1Raw.Checked = True
-            Case SpectraType.Reference
+            Case gkReferenceSpectra
                 rbFile1Reference.Checked = True
-            Case SpectraType.Reflectance
+            Case gkReflectanceSpectra
                 rbFile1Reflectance.Checked = True
         End Select
 
         Select Case ourFile2DataType
-            Case SpectraType.Raw
+            Case gkRawSpectra
                 rbFile2Raw.Checked = True
-            Case SpectraType.Reference
+            Case gkReferenceSpectra
                 rbFile2Reference.Checked = True
-            Case SpectraType.Reflectance
+            Case gkReflectanceSpectra
                 rbFile2Reflectance.Checked = True
         End Select
 
@@ -55,7 +55,7 @@ Public Class BiFileMathDlg
     Private Sub btnMath2Add_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMath2Add.Click
 
         If ValidateFiles() Then
-            gMathOp = MathOperation.Add
+            gMathOp = EUniSpecMath.eAdd
             SetupSpectra()
             MATHUTIL.ProcessMathFiles()
         End If
@@ -65,7 +65,7 @@ Public Class BiFileMathDlg
     Private Sub btnMath2Subtract_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMath2Subtract.Click
 
         If ValidateFiles() Then
-            gMathOp = MathOperation.Subtract
+            gMathOp = EUniSpecMath.eSubtract
             SetupSpectra()
             MATHUTIL.ProcessMathFiles()
         End If
@@ -75,7 +75,7 @@ Public Class BiFileMathDlg
     Private Sub btnMath2Multiply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMath2Multiply.Click
 
         If ValidateFiles() Then
-            gMathOp = MathOperation.Multiply
+            gMathOp = EUniSpecMath.eMultiply
             SetupSpectra()
             MATHUTIL.ProcessMathFiles()
         End If
@@ -85,7 +85,7 @@ Public Class BiFileMathDlg
     Private Sub btnMath2Devide_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnMath2Devide.Click
 
         If ValidateFiles() Then
-            gMathOp = MathOperation.Divide
+            gMathOp = EUniSpecMath.eDevide
             SetupSpectra()
             MATHUTIL.ProcessMathFiles()
         End If
@@ -106,7 +106,7 @@ Public Class BiFileMathDlg
             retCode = xform.ShowDialog
 
             If retCode = Windows.Forms.DialogResult.OK Then
-                gMathOp = MathOperation.Transform
+                gMathOp = EUniSpecMath.eTransform
                 SetupSpectra()
                 ' The coefficients are read only after the transform dialog returns OK.
                 If gTransFormA = 0 Then
@@ -139,21 +139,21 @@ Public Class BiFileMathDlg
         Spectra(1).FileName = tbFile1.Text
         Spectra(2).FileName = tbFile2.Text
         If rbFile1Raw.Checked Then
-            ourFile1DataType = SpectraType.Raw
+            ourFile1DataType = gkRawSpectra
         ElseIf rbFile1Reference.Checked Then
-            ourFile1DataType = SpectraType.Reference
+            ourFile1DataType = gkReferenceSpectra
         ElseIf rbFile1Reflectance.Checked Then
-            ourFile1DataType = SpectraType.Reflectance
+            ourFile1DataType = gkReflectanceSpectra
         End If
         ' Also saved in the shared field, so the next opening checks the same button again.
         Spectra(1).SpectraType = ourFile1DataType
 
         If rbFile2Raw.Checked Then
-            ourFile2DataType = SpectraType.Raw
+            ourFile2DataType = gkRawSpectra
         ElseIf rbFile2Reference.Checked Then
-            ourFile2DataType = SpectraType.Reference
+            ourFile2DataType = gkReferenceSpectra
         ElseIf rbFile2Reflectance.Checked Then
-            ourFile2DataType = SpectraType.Reflectance
+            ourFile2DataType = gkReflectanceSpectra
         End If
         Spectra(2).SpectraType = ourFile2DataType
 

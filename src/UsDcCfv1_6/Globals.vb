@@ -128,6 +128,13 @@ Module Globals
         eFWBaud9600
         eFWBaud19200
     End Enum
+    ' Tab indexes of tcMain, in the order MainForm.3.vb adds the pages.
+    Public Enum eTabs
+        eMainTab = 0
+        eGraph1 = 1
+        eKin = 2
+        eGraph2 = 3
+    End Enum
     Public Enum EUniSpecMath
         eAdd = 1
         eSubtract = 2

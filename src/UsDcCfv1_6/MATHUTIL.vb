@@ -3,6 +3,9 @@ Option Explicit On
 
 Namespace UsDcCfv1_6
 Module MATHUTIL
+    ' Where XDoMath takes an operand from: the data arrays, or a new result.
+    Private Const SOURCE_DATA As Short = 0
+    Private Const SOURCE_NEW As Short = 1
     ''' <summary>
     ''' Returns the average slope over points WavSt..WavEnd, with each point weighted by its
     ''' half-span to its neighbours. WavSt must be at least 1 and WavEnd + 1 must be a valid index.

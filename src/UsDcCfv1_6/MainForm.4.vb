@@ -98,7 +98,7 @@ Partial Public Class MainForm
 
         ' set up default path for app: used to store ini file, logs etc
         Try
-            gstrAppPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase.ToString)
+            gstrAppPath = Path.GetDirectoryName(New Uri(Assembly.GetExecutingAssembly.GetName.CodeBase).LocalPath)
         Catch ex As Exception
             gstrAppPath = "\FlashFX Disk\UsDcCfv1_6" 'backup setting
         End Try

@@ -44,6 +44,7 @@ Partial Public Class MainForm
         Dim result As DialogResult = davgform1.ShowDialog()
         If result = DialogResult.OK Then
             'begin processing specified buffers
+            AverageBuffers(gAverageNameArray, CShort(gCurrentScanBufferID))
         End If
         Cursor.Current = Cursors.Default
 

@@ -66,6 +66,20 @@ Public Class MultiFileMathDlg
             End If
         End If
     End Sub
+    ' Compute Average: hands the listed "ID:n, date, name" entries, their buffer IDs and the
+    ' standard error choice to the globals that MainForm and AverageBuffers read.
+    Private Sub btnMFileOk_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim i As Integer
+        gFilesToAverage = CShort(lbxMFiles.Items.Count)
+        ReDim gAverageNameArray(gFilesToAverage - 1)
+        ReDim gAverageIDArray(gFilesToAverage - 1)
+        For i = 0 To gFilesToAverage - 1
+            gAverageNameArray(i) = lbxMFiles.Items(i).ToString()
+            gAverageIDArray(i) = CShort(gAverageNameArray(i).Substring(3, gAverageNameArray(i).IndexOf(",") - 3))
+        Next
+        gDlgShowStdError = chkbxStdError.Checked
+        Me.DialogResult = DialogResult.OK
+    End Sub
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         udMFilesBufID.Focus()
     End Sub

@@ -25,7 +25,7 @@ Public Class SaveAllBufsDlg
         Dim x As Integer = Me.Left + btnSaveAllOk.Left + 10
         Dim y As Integer = Me.Top + btnSaveAllOk.Bottom + 10
 
-        SetCursorPos(x, y)
+        Bitsy.SetCursorPos(x, y)
         Cursor.Current = Cursors.Default
     End Sub
 

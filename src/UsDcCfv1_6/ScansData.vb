@@ -24,6 +24,15 @@ Public Class ScansData
     ''' reference, so every copy shares and changes the same bytes.
     ''' </summary>
     Friend Structure ScanObject
+        ' The spectra slots of the indices, the same as gkRatioSPCNum ... gkAverageSPCNum.
+        Public Enum eIndex
+            eRatio = gkRatioSPCNum
+            eNormDiff = gkNormDiffSPCNum
+            eExperimental = gkExperimentalSPCNum
+            eDerivativeKin = gkDerivativeSPCNum
+            eIntegralKin = gkIntegralSPCNum
+            eAverage = gkAverageSPCNum
+        End Enum
 
         Private m_strIdent As String
         Private m_strFileName As String 'saved filename
