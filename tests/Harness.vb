@@ -46,7 +46,7 @@ Public Module Harness
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
         Dim top As Form = Nothing
         For Each f As Form In Application.OpenForms
-            If f IsNot gMainForm AndAlso f.Visible AndAlso Not myHandled.Contains(f) Then top = f
+            If f IsNot gMainForm AndAlso f.Visible AndAlso f.Modal AndAlso Not myHandled.Contains(f) Then top = f
         Next
         If top Is Nothing Then
             ' Ready once the main window has stood alone for a few ticks: no dialog of OnLoad is

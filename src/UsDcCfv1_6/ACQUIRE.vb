@@ -1540,7 +1540,7 @@ Module ACQUIRE
                     ' The 500 ms pause after S comes before the scan parameters are sent to
                     ' channel A.
                     Thread.Sleep(500)
-                    SendScanParameters(CShort(gIntegTime), gNumToAverage, gIntensity, 0, 10, 1)
+                    SendScanParameters(aIT, aSPA, aIntensity, aScanNun, aInterval, aRA)
                 End If
             End If
 
@@ -1648,7 +1648,7 @@ Module ACQUIRE
                         Buf(0) = Asc("S")
                         SerialPort.Output = Buf
                     End If
-                    SendScanParameters(CShort(gIntegTime), gNumToAverage, gIntensity, 0, 10, 1)
+                    SendScanParameters(aIT, aSPA, aIntensity, aScanNun, aInterval, aRA)
                     ' "Z" is the last byte of init, sent after channel B's scan parameters.
                     Buf(0) = Asc("Z")
                     SerialPort.Output = Buf
