@@ -202,6 +202,10 @@ Namespace SciCom.GPSToolKit
             AddHandler port.DataReceived, Sub() OnData(port)
             AddHandler port.OnError, Sub(message) Disconnected()
             port.Open()
+            If Not port.Connected Then
+                port.Close()
+                Throw New IO.IOException("No GPS receiver answers on " & portName)
+            End If
             myPort = port
             myLastData = DateTime.Now
             myDisconnected = False

@@ -78,6 +78,13 @@ Namespace OpenNETCF.IO.Serial
             Return Environment.GetEnvironmentVariable(PortName.TrimEnd(":"c).ToUpperInvariant())
         End Function
 
+        ''' <summary>True while a peer is on the line.</summary>
+        Friend ReadOnly Property Connected() As Boolean
+            Get
+                Return myClient IsNot Nothing
+            End Get
+        End Property
+
         Public ReadOnly Property IsOpen() As Boolean
             Get
                 Return myOpen

@@ -12,7 +12,6 @@ Public Module Harness
     Private ReadOnly myHandled As New HashSet(Of Form)
     Private myThread As Thread
     Private myReady As Boolean
-    Private myQuietTicks As Integer
 
     Public ReadOnly Property AppDir() As String
         Get
@@ -32,6 +31,26 @@ Public Module Harness
         Answer(Sub(f As Form) action(DirectCast(f, T)))
     End Sub
 
+    ''' <summary>Answers the next file dialog by typing the path and pressing Open or Save.</summary>
+    Public Sub AnswerFile(ByVal filePath As String)
+        Answer(Sub(f As Form)
+                   Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+                   Dim owner As Object = f.GetType().GetField("owner", flags).GetValue(f)
+                   DirectCast(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(owner), ComboBox).Text = filePath
+                   DirectCast(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner), Button).PerformClick()
+               End Sub)
+    End Sub
+
+    ''' <summary>Opens a modal dialog of type T through the action, and returns the dialog while it stays open.</summary>
+    Public Function OpenDialog(Of T As Form)(ByVal action As Action) As T
+        Dim shown As T = Nothing
+        WaitUntil(Function() Run(Function() Application.OpenForms.Cast(Of Form)().All(Function(f) f Is gMainForm OrElse Not f.Visible)))
+        Answer(Of T)(Sub(d) shown = d)
+        gMainForm.BeginInvoke(action)
+        WaitUntil(Function() shown IsNot Nothing)
+        Return shown
+    End Function
+
     Public Function MessageText(ByVal f As Form) As String
         Dim field As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
         Return If(field Is Nothing, f.Text, CStr(field.GetValue(f)))
@@ -49,18 +68,15 @@ Public Module Harness
             If f IsNot gMainForm AndAlso f.Visible AndAlso f.Modal AndAlso Not myHandled.Contains(f) Then top = f
         Next
         If top Is Nothing Then
-            ' Ready once the main window has stood alone for a few ticks: no dialog of OnLoad is
-            ' still to come, since between two of them no tick can run.
-            If gMainForm IsNot Nothing AndAlso gMainForm.Visible AndAlso Application.OpenForms.Count = 1 Then
-                myQuietTicks += 1
-                If myQuietTicks >= 4 Then myReady = True
-            Else
-                myQuietTicks = 0
-            End If
+            ' Ready once the main window stands alone outside OnLoad (whose dialogs run their
+            ' own loops, in which this tick runs too).
+            If gMainForm IsNot Nothing AndAlso gMainForm.Visible AndAlso Application.OpenForms.Count = 1 AndAlso
+               Not New Diagnostics.StackTrace().ToString().Contains("OnLoad") Then myReady = True
             Return
         End If
-        myQuietTicks = 0
         myHandled.Add(top)
+        Dim shown As Form = top
+        AddHandler top.VisibleChanged, Sub() If Not shown.Visible Then myHandled.Remove(shown)
         SyncLock Seen
             Seen.Add(top.GetType().Name & ": " & MessageText(top))
         End SyncLock
@@ -79,9 +95,12 @@ Public Module Harness
 
     ''' <summary>Starts the program; withoutIni removes Unispec.ini first, as on a first start.</summary>
     Public Sub StartProgram(Optional ByVal withoutIni As Boolean = False)
+        If myThread IsNot Nothing AndAlso myThread.IsAlive Then Throw New InvalidOperationException("the program from the last test still runs")
         If withoutIni Then File.Delete(Path.Combine(AppDir, "Unispec.ini"))
         myReady = False
-        myQuietTicks = 0
+        SyncLock Seen
+            Seen.Clear()
+        End SyncLock
         gMainForm = Nothing
         myHandled.Clear()
         myThread = New Thread(
@@ -92,6 +111,7 @@ Public Module Harness
                 MainForm.Main()
                 answerer.Dispose()
             End Sub)
+        myThread.IsBackground = True
         myThread.SetApartmentState(ApartmentState.STA)
         myThread.Start()
         WaitUntil(Function() myReady, 30000)
@@ -109,28 +129,28 @@ Public Module Harness
     ''' <summary>File > Exit, then waits for Sub Main to return.</summary>
     Public Sub StopProgram()
         If myThread Is Nothing OrElse Not myThread.IsAlive Then Return
-        gMainForm.BeginInvoke(New Action(Sub() gMainForm.miFileExit.PerformClick()))
+        ' Dialogs first: File > Exit taken inside a dialog's loop would leave the main loop running.
+        Run(Sub()
+                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                    If f IsNot gMainForm Then f.Close()
+                Next
+            End Sub)
+        WaitUntil(Function() Application.OpenForms.Count = 1)
+        Threading.Thread.Sleep(200)
+        gMainForm.BeginInvoke(New Action(Sub()
+                                             ' The GPS form lives as long as the program; dispose it on its own thread.
+                                             If gGpsFrm IsNot Nothing Then gGpsFrm.Dispose()
+                                             gGpsFrm = Nothing
+                                             gMainForm.miFileExit.PerformClick()
+                                         End Sub))
         myThread.Join(30000)
     End Sub
 
     Public Sub WaitUntil(ByVal condition As Func(Of Boolean), Optional ByVal timeoutMs As Integer = 10000)
         Dim until As DateTime = DateTime.Now.AddMilliseconds(timeoutMs)
         Do Until condition()
-            If DateTime.Now > until Then Throw New TimeoutException("condition not met; dialogs seen:" & vbLf & SeenText())
+            If DateTime.Now > until Then Throw New TimeoutException("condition not met; open: " & String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(f) f.GetType().Name & If(f.Visible, "", "(hidden)"))) & "; dialogs seen:" & vbLf & SeenText())
             Thread.Sleep(20)
         Loop
     End Sub
 End Module
-
-''' <summary>Base of the tests that use the running program: starts it before, stops it after.</summary>
-Public MustInherit Class ProgramTest
-    Implements IDisposable
-
-    Protected Sub New()
-        StartProgram()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        StopProgram()
-    End Sub
-End Class

@@ -34,7 +34,7 @@ Partial Class Gps_PT_Frm
         Me.tbxLon = New System.Windows.Forms.TextBox
         Me.lblAlt = New System.Windows.Forms.Label
         Me.tbxAlt = New System.Windows.Forms.TextBox
-        Me.SatPicture = New System.Windows.Forms.DataGrid
+        Me.SatPicture = New System.Windows.Forms.PictureBox
         Me.pnlSat = New System.Windows.Forms.Panel
         Me.lblSNR = New System.Windows.Forms.Label
         Me.pnlFixClor = New System.Windows.Forms.Panel
@@ -213,7 +213,7 @@ Partial Class Gps_PT_Frm
         '
         'SatPicture
         '
-        Me.SatPicture.BackgroundColor = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
+        Me.SatPicture.BackColor = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
         Me.SatPicture.Location = New System.Drawing.Point(11, 215)
         Me.SatPicture.Name = "SatPicture"
         Me.SatPicture.Size = New System.Drawing.Size(200, 200)
@@ -340,7 +340,7 @@ Partial Class Gps_PT_Frm
     Friend WithEvents lblAlt As System.Windows.Forms.Label
     Friend WithEvents tbxAlt As System.Windows.Forms.TextBox
 
-    Friend WithEvents SatPicture As System.Windows.Forms.DataGrid
+    Friend WithEvents SatPicture As System.Windows.Forms.PictureBox
     Friend WithEvents pnlSat As System.Windows.Forms.Panel
 
     Friend WithEvents lblSNR As System.Windows.Forms.Label
