@@ -827,7 +827,7 @@ Module MATHUTIL
                 Next Index
             Case 4 ' A / B
                 For Index = 0 To Spectra(gnSPCNum).NumPoints - 1
-                    If DataArray(2, Index) <> 0.0 Then
+                    If Array2(2, Index) <> 0.0 Then
                         DataArray(gnSPCNum, Index) = Array1(1, Index) / Array2(2, Index)
                     Else
                         DataArray(gnSPCNum, Index) = 1.0
