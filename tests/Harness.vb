@@ -85,7 +85,8 @@ Public Module Harness
             If myAnswers.Count > 0 Then action = myAnswers.Dequeue()
         End SyncLock
         If action IsNot Nothing Then
-            action(top)
+            ' Posted, not run here: a dialog that the action opens needs the next ticks to answer it.
+            top.BeginInvoke(New Action(Sub() action(top)))
         ElseIf top.GetType().Name = "MessageBoxForm" Then
             top.DialogResult = DialogResult.OK
         Else

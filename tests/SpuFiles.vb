@@ -39,6 +39,12 @@ Public Module SpuFiles
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
     End Sub
 
+    ''' <summary>A click on a control, as the pen gives it (PerformClick skips a control that Mono
+    ''' does not count as selectable).</summary>
+    Public Sub Click(ByVal target As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>A key typed on the form, as its OnKeyPress receives it.</summary>
     Public Sub Key(ByVal target As Control, ByVal c As Char)
         GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {New KeyPressEventArgs(c)})
