@@ -12,8 +12,10 @@ Namespace OpenNETCF.IO
             Public TotalFreeBytes As Long
         End Class
 
-        ''' <summary>Free space of the drive that holds the folder.</summary>
+        ''' <summary>Free space of the drive that holds the folder; with no folder, as the platform
+        ''' call does, of the current one.</summary>
         Public Shared Function GetDiskFreeSpace(ByVal directoryName As String) As DiskFreeSpace
+            If String.IsNullOrEmpty(directoryName) Then directoryName = Environment.CurrentDirectory
             Dim drive As New DriveInfo(Path.GetPathRoot(Path.GetFullPath(directoryName)))
             Dim space As New DiskFreeSpace
             space.FreeBytesAvailable = drive.AvailableFreeSpace

@@ -94,10 +94,11 @@ Public Module Harness
         End If
     End Sub
 
-    ''' <summary>Starts the program; withoutIni removes Unispec.ini first, as on a first start.</summary>
-    Public Sub StartProgram(Optional ByVal withoutIni As Boolean = False)
+    ''' <summary>Starts the program, by default without Unispec.ini as on a first start, so that no
+    ''' test class sees the settings that another left.</summary>
+    Public Sub StartProgram(Optional ByVal keepIni As Boolean = False)
         If myThread IsNot Nothing AndAlso myThread.IsAlive Then Throw New InvalidOperationException("the program from the last test still runs")
-        If withoutIni Then File.Delete(Path.Combine(AppDir, "Unispec.ini"))
+        If Not keepIni Then File.Delete(Path.Combine(AppDir, "Unispec.ini"))
         myReady = False
         SyncLock Seen
             Seen.Clear()

@@ -7,7 +7,7 @@ Public Class IniTests
         File.WriteAllLines(ini, {"[Acquisition]", "Integration Time=1234", "Number to Average=3", "Default Path=" & data,
                                  "Cal Coeff A=310.5", "Cal Coeff B=3.25", "Cal Coeff C=-.0003", "Cal Coeff D=309", "Cal Coeff E=3.3", "Cal Coeff F=-.0002",
                                  "Serialport=3", "DebugLog Level=2"})
-        StartProgram()
+        StartProgram(keepIni:=True)
         Try
             Assert.Equal(1234, Run(Function() gIntegTime))
             Assert.Equal(3S, Run(Function() gNumToAverage))

@@ -3,7 +3,7 @@ Public Class StartTests
     Public Sub FirstStartTakesDefaultsShowsTabsAndExitWritesIni()
         Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.OK)
         Answer(Of SysParamDlg)(Sub(d) d.btnSysParamCancel.PerformClick())
-        StartProgram(withoutIni:=True)
+        StartProgram()
         Try
             Assert.Contains("detector coefficients", SeenText())
             Assert.Contains("SysParamDlg", SeenText())
