@@ -88,6 +88,13 @@ Public Class ProcessDataTests
     Public Sub TransformComputesLinearCombination()
         Dim dlg As BiFileMathDlg = OpenMath(gMainForm.miProcessTransform)
         Answer(Of TransDlgForm)(Sub(t)
+                                    t.ABox.Text = "two"
+                                    t.ValidateChildren()
+                                    t.DialogResult = DialogResult.Cancel
+                                End Sub)
+        Run(Sub() dlg.btnMath2Trans.PerformClick())
+        Assert.Contains("Factor A must be a number.", SeenText())
+        Answer(Of TransDlgForm)(Sub(t)
                                     t.ABox.Text = "2"
                                     t.BBox.Text = "3"
                                     t.CBox.Text = "1.5"

@@ -56,6 +56,10 @@ Public Class SpectrometerTests
         Assert.Equal(1, Run(Function() gMainForm.tcMain.SelectedIndex))
         Assert.NotEqual("", Row(4))
         Assert.True(File.Exists(Path.Combine(Run(Function() gstrDefaultDataPath), Row(4))))
+        ' The toolbar's scan button (image 1) and key 2 scan too.
+        Run(Sub() GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(gMainForm.tlbrMain, {New ToolBarButtonClickEventArgs(gMainForm.tlbrMain.Buttons(1))}))
+        Run(Sub() Key(gMainForm, "2"c))
+        Assert.Equal(before + 3, Run(Function() gCurrentScanBufferID))
     End Sub
 
     <Fact>
@@ -79,7 +83,7 @@ Public Class SpectrometerTests
     <Fact>
     Public Sub DarkScanFillsBufferZeroAndLaterScansAreDarkCorrected()
         myDevice.Covered = True
-        Run(Sub() gMainForm.miExecuteDark.PerformClick())
+        Run(Sub() Key(gMainForm, "3"c))
         myDevice.Covered = False
         Assert.Equal(-1, Run(Function() gDarkCorrectionOn))
         Assert.InRange(Run(Function() DataArray(8, 100)), Spectrometer.DarkLevel - 30, Spectrometer.DarkLevel + 30)
@@ -106,19 +110,30 @@ Public Class SpectrometerTests
     End Sub
 
     <Fact>
+    Public Sub AutoIntegrationBeforeScanProbesFirst()
+        SetPreferences(Sub(d) d.cbxAutoExposure.Checked = True)
+        Dim mark As Integer = myDevice.Log.Count
+        Run(Sub() gMainForm.miExecuteScan.PerformClick())
+        Dim after As String = String.Join(vbLf, myDevice.Log.Skip(mark))
+        Assert.StartsWith("parameters IT=40 SPA=1", after)
+        Assert.Contains("scan IT=" & Run(Function() gIntegTime), after.Substring(after.IndexOf("scan IT=40") + 10))
+        Run(Sub() gDoITOnScan = False)
+    End Sub
+
+    <Fact>
     Public Sub PreferencesSendScanParametersAndPulseTriggerAroundScans()
         SetPreferences(Sub(d)
-                           d.udITime.Value = 150
+                           d.udITime.Value = 123
                            d.udSPA.Value = 3
                            d.rbHiPulse.Checked = True
                        End Sub)
-        Assert.Contains("parameters IT=1500 SPA=3", myDevice.LogText())
+        Assert.True(myDevice.LogText().Contains("parameters IT=1230 SPA=3"), myDevice.LogText())
         Dim mark As Integer = myDevice.Log.Count
         Run(Sub() gMainForm.miExecuteScan.PerformClick())
         Dim after As List(Of String) = myDevice.Log.Skip(mark).ToList()
         Assert.StartsWith("trigger high", after(0))
         Assert.StartsWith("trigger low", after(1))
-        Assert.StartsWith("scan IT=1500 SPA=3", after(2))
+        Assert.StartsWith("scan IT=1230 SPA=3", after(2))
     End Sub
 
     <Fact>

@@ -122,7 +122,7 @@ Friend Class TransDlgForm
     Private Sub ABox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ABox.Validating
         Try
             ' E.CANCEL IS NEVER SET, SO FOCUS STILL LEAVES THE BOX.
-            Val(ABox.Text)
+            Convert.ToDouble(ABox.Text)
         Catch ex As Exception
             MsgBox("Factor A must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -131,7 +131,7 @@ Friend Class TransDlgForm
 
     Private Sub BBox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles BBox.Validating
         Try
-            Val(BBox.Text)
+            Convert.ToDouble(BBox.Text)
         Catch ex As Exception
             MsgBox("Factor B must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -140,7 +140,7 @@ Friend Class TransDlgForm
 
     Private Sub CBox_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CBox.Validating
         Try
-            Val(CBox.Text)
+            Convert.ToDouble(CBox.Text)
         Catch ex As Exception
             MsgBox("Factor C must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
