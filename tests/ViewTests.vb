@@ -24,6 +24,17 @@ Public Class ViewTests
         Return File.ReadAllText(Path.Combine(AppDir, "Unispec.ini"))
     End Function
 
+    ''' <summary>Setup > Indices...: the ratio 800/680 nm and the derivative at 700 nm.</summary>
+    Private Shared Sub DefineRatioAndDerivative()
+        Answer(Of IndexSetup)(Sub(d)
+                                  d.tbNumerator.Text = "800"
+                                  d.tbDenominator.Text = "680"
+                                  d.tbDerivative.Text = "700"
+                                  d.btnOK.PerformClick()
+                              End Sub)
+        Run(Sub() gMainForm.miIndices.PerformClick())
+    End Sub
+
     Private Shared Function Tab() As Integer
         Return Run(Function() gMainForm.tcMain.SelectedIndex)
     End Function
@@ -53,13 +64,7 @@ Public Class ViewTests
 
     <Fact>
     Public Sub IndexSetupSavesDefinitionsAndIndexTabsUseThem()
-        Answer(Of IndexSetup)(Sub(d)
-                                  d.tbNumerator.Text = "800"
-                                  d.tbDenominator.Text = "680"
-                                  d.tbDerivative.Text = "700"
-                                  d.btnOK.PerformClick()
-                              End Sub)
-        Run(Sub() gMainForm.miIndices.PerformClick())
+        DefineRatioAndDerivative()
         Assert.Contains("Ratio Numerator=800", Ini())
         Assert.Equal(800.0F, Run(Function() CSng(gIndexVal.RatioNumerator)))
         Run(Sub() gMainForm.tcMain.SelectedIndex = 2)
@@ -85,13 +90,7 @@ Public Class ViewTests
         For Each name As String In {"Ratio.dat", "NormDiff.dat", "Experimental.dat", "Derivative.dat", "Integral.dat", "Average.dat"}
             File.Delete(Path.Combine(data, name))
         Next
-        Answer(Of IndexSetup)(Sub(d)
-                                  d.tbNumerator.Text = "800"
-                                  d.tbDenominator.Text = "680"
-                                  d.tbDerivative.Text = "700"
-                                  d.btnOK.PerformClick()
-                              End Sub)
-        Run(Sub() gMainForm.miIndices.PerformClick())
+        DefineRatioAndDerivative()
         ' The Index Buffers tab builds the index table that the files are written from.
         Run(Sub() gMainForm.tcMain.SelectedIndex = 2)
         Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.Yes)

@@ -3,56 +3,28 @@
 ' NMEA 0183 sentences RMC, GGA, GSA and GSV, each with its XOR checksum, about once a second for
 ' the position, altitude and number of satellites it was given.
 Imports System.Globalization
-Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
 
 Namespace Devices
     Public Class GpsReceiver
+        Inherits TcpDevice
+
         Public Latitude As Double
         Public Longitude As Double
         Public AltitudeMeters As Double
         Public SatelliteCount As Integer
         Public IntervalMs As Integer = 1000
 
-        Private ReadOnly myListener As TcpListener
-
         Public Sub New(ByVal port As Integer, ByVal aLatitude As Double, ByVal aLongitude As Double, ByVal aAltitude As Double, ByVal aSatellites As Integer)
+            MyBase.New(port)
             Latitude = aLatitude
             Longitude = aLongitude
             AltitudeMeters = aAltitude
             SatelliteCount = Math.Max(0, Math.Min(12, aSatellites))
-            myListener = New TcpListener(IPAddress.Loopback, port)
-            myListener.Start()
-            Dim accepter As New Thread(AddressOf AcceptLoop)
-            accepter.IsBackground = True
-            accepter.Start()
         End Sub
 
-        Public ReadOnly Property Port() As Integer
-            Get
-                Return CType(myListener.LocalEndpoint, IPEndPoint).Port
-            End Get
-        End Property
-
-        Public Sub [Stop]()
-            myListener.Stop()
-        End Sub
-
-        Private Sub AcceptLoop()
-            Try
-                Do
-                    Dim client As TcpClient = myListener.AcceptTcpClient()
-                    Dim sender As New Thread(Sub() Transmit(client))
-                    sender.IsBackground = True
-                    sender.Start()
-                Loop
-            Catch ex As SocketException
-            Catch ex As ObjectDisposedException
-            End Try
-        End Sub
-
-        Private Sub Transmit(ByVal client As TcpClient)
+        Protected Overrides Sub Serve(ByVal client As TcpClient)
             Try
                 Dim stream As NetworkStream = client.GetStream()
                 Do

@@ -4,12 +4,13 @@
 ' start, channel select, scan parameters, scans sent in 16 acknowledged blocks and the output
 ' trigger. Its counts come from a simple model: dark level + illumination x spectral shape x
 ' integration time, with channel B a reflectance curve times channel A.
-Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
 
 Namespace Devices
     Public Class Spectrometer
+        Inherits TcpDevice
+
         Public Const Pixels As Integer = 256
         Public Const DarkLevel As Integer = 1000
         ''' <summary>Counts per 0.1 ms of integration at the top of the spectral shape.</summary>
@@ -25,7 +26,6 @@ Namespace Devices
         Public NumberToAverage As Integer = 1
         Public TriggerHigh As Boolean
 
-        Private ReadOnly myListener As TcpListener
         Private myClient As TcpClient
         Private ReadOnly myLock As New Object
         Private ReadOnly myRandom As New Random(1)
@@ -39,21 +39,11 @@ Namespace Devices
         Private myBlock As Integer = -1
 
         Public Sub New(ByVal port As Integer)
-            myListener = New TcpListener(IPAddress.Loopback, port)
-            myListener.Start()
-            Dim accepter As New Thread(AddressOf AcceptLoop)
-            accepter.IsBackground = True
-            accepter.Start()
+            MyBase.New(port)
         End Sub
 
-        Public ReadOnly Property Port() As Integer
-            Get
-                Return CType(myListener.LocalEndpoint, IPEndPoint).Port
-            End Get
-        End Property
-
-        Public Sub [Stop]()
-            myListener.Stop()
+        Public Overrides Sub [Stop]()
+            MyBase.Stop()
             SyncLock myLock
                 If myClient IsNot Nothing Then myClient.Close()
             End SyncLock
@@ -72,26 +62,15 @@ Namespace Devices
             Console.WriteLine("spectrometer: " & line)
         End Sub
 
-        Private Sub AcceptLoop()
-            Try
-                Do
-                    Dim client As TcpClient = myListener.AcceptTcpClient()
-                    client.NoDelay = True
-                    SyncLock myLock
-                        ' A reopened port replaces the old connection, as one serial line would.
-                        If myClient IsNot Nothing Then myClient.Close()
-                        myClient = client
-                    End SyncLock
-                    Dim reader As New Thread(Sub() Serve(client))
-                    reader.IsBackground = True
-                    reader.Start()
-                Loop
-            Catch ex As SocketException
-            Catch ex As ObjectDisposedException
-            End Try
+        ''' <summary>A reopened port replaces the old connection, as one serial line would.</summary>
+        Protected Overrides Sub Accepted(ByVal client As TcpClient)
+            SyncLock myLock
+                If myClient IsNot Nothing Then myClient.Close()
+                myClient = client
+            End SyncLock
         End Sub
 
-        Private Sub Serve(ByVal client As TcpClient)
+        Protected Overrides Sub Serve(ByVal client As TcpClient)
             Try
                 Dim stream As NetworkStream = client.GetStream()
                 Do
