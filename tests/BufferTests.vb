@@ -72,7 +72,7 @@ Public Class BufferTests
         Answer(Of SaveAllBufsDlg)(Sub(d)
                                       d.tbxFilePrefix.Text = "all"
                                       d.udFileIndex.Value = 7
-                                      d.btnSaveAllOk.PerformClick()
+                                      Click(d.btnSaveAllOk)
                                   End Sub)
         Run(Sub() gMainForm.miFileSaveAll.PerformClick())
         Assert.True(File.Exists(first))
@@ -81,7 +81,7 @@ Public Class BufferTests
         Run(Sub() gMainForm.dgScanBuffers(3, 4) = "")
         Answer(Of SaveAllBufsDlg)(Sub(d)
                                       d.udFileIndex.Value = 7
-                                      d.btnSaveAllOk.PerformClick()
+                                      Click(d.btnSaveAllOk)
                                       ' No keeps the dialog open for another index; then Cancel.
                                       d.DialogResult = DialogResult.Cancel
                                   End Sub)
@@ -94,17 +94,17 @@ Public Class BufferTests
     <Fact>
     Public Sub ToggleRcfAndGraphKeepTheirLimits()
         SelectRow(0)
-        Run(Sub() gMainForm.btnToggleRCF.PerformClick())
+        Run(Sub() Click(gMainForm.btnToggleRCF))
         Assert.Contains("Can not use Dark scan as RCF.", SeenText())
         SelectRow(2)
-        Run(Sub() gMainForm.btnToggleRCF.PerformClick())
+        Run(Sub() Click(gMainForm.btnToggleRCF))
         Assert.Equal("RCF", Cell(2, 1))
         Assert.Equal(2S, Run(Function() gCurrentRcfID))
-        Run(Sub() gMainForm.btnToggleRCF.PerformClick())
+        Run(Sub() Click(gMainForm.btnToggleRCF))
         Assert.Equal("Data", Cell(2, 1))
         Assert.Equal(-1S, Run(Function() gCurrentRcfID))
         SelectRow(18)
-        Run(Sub() gMainForm.btnToggleGraph.PerformClick())
+        Run(Sub() Click(gMainForm.btnToggleGraph))
         Assert.Contains("Can not graph an empty buffer.", SeenText())
         Run(Sub()
                 For r As Integer = 4 To 11
@@ -113,7 +113,7 @@ Public Class BufferTests
             End Sub)
         For r As Integer = 1 To 9
             SelectRow(r)
-            If Cell(r, 2) = "No" Then Run(Sub() gMainForm.btnToggleGraph.PerformClick())
+            If Cell(r, 2) = "No" Then Run(Sub() Click(gMainForm.btnToggleGraph))
         Next
         Assert.Equal(8, Enumerable.Range(0, 20).Count(Function(r) Cell(r, 2) = "Yes"))
     End Sub
@@ -123,10 +123,10 @@ Public Class BufferTests
         ReadData(WriteSpu("erase1.spu", Function(i) 5, Function(i) 6))
         Dim row As Integer = Enumerable.Range(0, 20).Last(Function(r) Cell(r, 4) = "erase1.spu")
         SelectRow(row)
-        Run(Sub() gMainForm.btnToggleRCF.PerformClick())
+        Run(Sub() Click(gMainForm.btnToggleRCF))
         Answer(Of EraseBufsDlg)(Sub(d)
                                     d.rbOneBuffer.Checked = True
-                                    d.btnEBufsOK.PerformClick()
+                                    Click(d.btnEBufsOK)
                                 End Sub)
         Run(Sub() Click(gMainForm.btnEraseBuffers))
         Assert.Equal("", Cell(row, 3))
@@ -135,7 +135,7 @@ Public Class BufferTests
         Run(Sub() gDarkCorrectionOn = -1)
         Answer(Of EraseBufsDlg)(Sub(d)
                                     d.rbUserSave.Checked = True
-                                    d.btnEBufsOK.PerformClick()
+                                    Click(d.btnEBufsOK)
                                 End Sub)
         Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.Cancel)
         Run(Sub() Click(gMainForm.btnEraseBuffers))
@@ -147,7 +147,7 @@ Public Class BufferTests
         Assert.Equal(0, Run(Function() CInt(gDarkCorrectionOn)))
         Answer(Of EraseBufsDlg)(Sub(d)
                                     d.rbEraseAll.Checked = True
-                                    d.btnEBufsOK.PerformClick()
+                                    Click(d.btnEBufsOK)
                                 End Sub)
         Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.Yes)
         Run(Sub() Click(gMainForm.btnEraseBuffers))

@@ -37,14 +37,14 @@ Public Class GpsTests
                 frm.ComboPort.Text = port
                 frm.ComboLatLonFormat.SelectedIndex = 0
                 frm.ComboAltUnits.SelectedIndex = 0
-                frm.cmdOpen.PerformClick()
+                Click(frm.cmdOpen)
             End Sub)
         Return frm
     End Function
 
     Private Sub Disconnect(ByVal frm As Gps_PT_Frm)
         Run(Sub()
-                frm.cmdClose.PerformClick()
+                Click(frm.cmdClose)
                 frm.Close()
             End Sub)
     End Sub

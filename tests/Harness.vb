@@ -8,7 +8,7 @@ Imports System.Threading
 Public Module Harness
     ''' <summary>"Type: text" of each dialog and message box answered, oldest first.</summary>
     Public ReadOnly Seen As New List(Of String)
-    Private ReadOnly myAnswers As New Queue(Of Action(Of Form))
+    Private ReadOnly myAnswers As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
     Private ReadOnly myHandled As New HashSet(Of Form)
     Private myThread As Thread
     Private myReady As Boolean
@@ -19,25 +19,21 @@ Public Module Harness
         End Get
     End Property
 
-    ''' <summary>Answers the next dialog that opens with this action instead of closing it.</summary>
-    Public Sub Answer(ByVal action As Action(Of Form))
-        SyncLock myAnswers
-            myAnswers.Enqueue(action)
-        End SyncLock
-    End Sub
-
-    ''' <summary>Answers the next dialog, which must be a T, with this action.</summary>
+    ''' <summary>Answers the next dialog that is a T with this action instead of closing it; any
+    ''' other dialog that comes first gets the default answer.</summary>
     Public Sub Answer(Of T As Form)(ByVal action As Action(Of T))
-        Answer(Sub(f As Form) action(DirectCast(f, T)))
+        SyncLock myAnswers
+            myAnswers.Enqueue(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f As Form) action(DirectCast(f, T))))
+        End SyncLock
     End Sub
 
     ''' <summary>Answers the next file dialog by typing the path and pressing Open or Save.</summary>
     Public Sub AnswerFile(ByVal filePath As String)
-        Answer(Sub(f As Form)
+        Answer(Of Form)(Sub(f As Form)
                    Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
                    Dim owner As Object = f.GetType().GetField("owner", flags).GetValue(f)
                    DirectCast(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(owner), ComboBox).Text = filePath
-                   DirectCast(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner), Button).PerformClick()
+                   Click(DirectCast(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner), Button))
                End Sub)
     End Sub
 
@@ -82,7 +78,7 @@ Public Module Harness
         End SyncLock
         Dim action As Action(Of Form) = Nothing
         SyncLock myAnswers
-            If myAnswers.Count > 0 Then action = myAnswers.Dequeue()
+            If myAnswers.Count > 0 AndAlso myAnswers.Peek().Key.IsInstanceOfType(top) Then action = myAnswers.Dequeue().Value
         End SyncLock
         If action IsNot Nothing Then
             ' Posted, not run here: a dialog that the action opens needs the next ticks to answer it.

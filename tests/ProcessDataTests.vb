@@ -42,9 +42,9 @@ Public Class ProcessDataTests
         Dim dlg As BiFileMathDlg = OpenDialog(Of BiFileMathDlg)(Sub() item.PerformClick())
         Run(Sub()
                 dlg.udFirstBuf.Value = myData.First
-                dlg.btnSelect1.PerformClick()
+                Click(dlg.btnSelect1)
                 dlg.udSecondBuf.Value = myData.Second
-                dlg.btnSelect2.PerformClick()
+                Click(dlg.btnSelect2)
                 dlg.rbFile1Raw.Checked = True
                 dlg.rbFile2Raw.Checked = True
             End Sub)
@@ -58,7 +58,7 @@ Public Class ProcessDataTests
                                 title = g.Text
                                 g.DialogResult = DialogResult.OK
                             End Sub)
-        Run(Sub() button.PerformClick())
+        Run(Sub() Click(button))
         Return title
     End Function
 
@@ -92,13 +92,13 @@ Public Class ProcessDataTests
                                     t.ValidateChildren()
                                     t.DialogResult = DialogResult.Cancel
                                 End Sub)
-        Run(Sub() dlg.btnMath2Trans.PerformClick())
+        Run(Sub() Click(dlg.btnMath2Trans))
         Assert.Contains("Factor A must be a number.", SeenText())
         Answer(Of TransDlgForm)(Sub(t)
                                     t.ABox.Text = "2"
                                     t.BBox.Text = "3"
                                     t.CBox.Text = "1.5"
-                                    t.btnTransDlgOk.PerformClick()
+                                    Click(t.btnTransDlgOk)
                                 End Sub)
         Try
             Assert.Equal("Math operation result", Press(dlg.btnMath2Trans))
@@ -113,11 +113,11 @@ Public Class ProcessDataTests
         Dim title As String = Nothing
         Answer(Of MultiFileMathDlg)(Sub(d)
                                         d.udMFilesBufID.Value = myData.First
-                                        d.btnMFileAdd.PerformClick()
+                                        Click(d.btnMFileAdd)
                                         d.udMFilesBufID.Value = myData.Second
-                                        d.btnMFileAdd.PerformClick()
+                                        Click(d.btnMFileAdd)
                                         d.chkbxStdError.Checked = False
-                                        d.btnMFileOk.PerformClick()
+                                        Click(d.btnMFileOk)
                                     End Sub)
         Answer(Of GraphDlg)(Sub(g)
                                 title = g.Text

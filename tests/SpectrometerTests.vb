@@ -38,7 +38,7 @@ Public Class SpectrometerTests
     Private Sub SetPreferences(ByVal change As Action(Of PrefsDlg))
         Answer(Of PrefsDlg)(Sub(d)
                                 change(d)
-                                d.btnPrefsOK.PerformClick()
+                                Click(d.btnPrefsOK)
                             End Sub)
         Run(Sub() gMainForm.miPreferences.PerformClick())
     End Sub
@@ -127,7 +127,7 @@ Public Class SpectrometerTests
                            d.udSPA.Value = 3
                            d.rbHiPulse.Checked = True
                        End Sub)
-        Assert.True(myDevice.LogText().Contains("parameters IT=1230 SPA=3"), myDevice.LogText())
+        Assert.True(myDevice.LogText().Contains("parameters IT=1230 SPA=3"), SeenText() & " IT=" & Run(Function() gIntegTime) & " req=" & Run(Function() gReqIntTime) & " spa=" & Run(Function() gNumToAverage) & " trig=" & Run(Function() gOutTriggerMode))
         Dim mark As Integer = myDevice.Log.Count
         Run(Sub() gMainForm.miExecuteScan.PerformClick())
         Dim after As List(Of String) = myDevice.Log.Skip(mark).ToList()

@@ -2,7 +2,7 @@ Public Class StartTests
     <Fact>
     Public Sub FirstStartTakesDefaultsShowsTabsAndExitWritesIni()
         Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.OK)
-        Answer(Of SysParamDlg)(Sub(d) d.btnSysParamCancel.PerformClick())
+        Answer(Of SysParamDlg)(Sub(d) Click(d.btnSysParamCancel))
         StartProgram()
         Try
             Assert.Contains("detector coefficients", SeenText())

@@ -30,7 +30,7 @@ Public Class ViewTests
                                   d.tbNumerator.Text = "800"
                                   d.tbDenominator.Text = "680"
                                   d.tbDerivative.Text = "700"
-                                  d.btnOK.PerformClick()
+                                  Click(d.btnOK)
                               End Sub)
         Run(Sub() gMainForm.miIndices.PerformClick())
     End Sub
@@ -43,7 +43,7 @@ Public Class ViewTests
     Public Sub ScanGraphViewsDrawAndTapPlacesCursor()
         Run(Sub()
                 gMainForm.dgScanBuffers.CurrentCell = New DataGridCell(1, 0)
-                If gMainForm.dgScanBuffers(1, 2).ToString() = "No" Then gMainForm.btnToggleGraph.PerformClick()
+                If gMainForm.dgScanBuffers(1, 2).ToString() = "No" Then Click(gMainForm.btnToggleGraph)
                 gMainForm.tcMain.SelectedIndex = 1
             End Sub)
         For Each view As RadioButton In {gMainForm.rbCh1, gMainForm.rbReflectance, gMainForm.rbAbsorbance, gMainForm.rbCh2}
@@ -79,7 +79,7 @@ Public Class ViewTests
             End Sub)
         Assert.Equal(-1, Run(Function() CInt(gMarkerActive)))
         Run(Sub() gMainForm.tcMain.SelectedIndex = 2)
-        Answer(Of IndexSetup)(Sub(d) d.btnCancel.PerformClick())
+        Answer(Of IndexSetup)(Sub(d) Click(d.btnCancel))
         Run(Sub() Click(gMainForm.btnIndexSetup))
         Assert.Contains("IndexSetup", SeenText().Split(ChrW(10)).Last())
     End Sub
@@ -108,7 +108,7 @@ Public Class ViewTests
                                    d.tbCoefA.Text = "350"
                                    d.cbxComPort.SelectedIndex = 0
                                    d.ckbxBinInterp.Checked = True
-                                   d.btnSysParamOK.PerformClick()
+                                   Click(d.btnSysParamOK)
                                End Sub)
         Run(Sub() gMainForm.miSystemParameters.PerformClick())
         Assert.Equal(350.0, Run(Function() gCoeffA), 3)
@@ -128,8 +128,8 @@ Public Class ViewTests
                                 d.udFileIndex.Value = 42
                                 d.cbxStoreScan.Checked = True
                                 d.udAutoScanInterval.Value = 5
-                                d.btnDefaultDataDirectory.PerformClick()
-                                d.btnPrefsOK.PerformClick()
+                                Click(d.btnDefaultDataDirectory)
+                                Click(d.btnPrefsOK)
                             End Sub)
         AnswerFile(Path.Combine(folder, "run.spu"))
         Run(Sub() gMainForm.miPreferences.PerformClick())
@@ -156,7 +156,7 @@ Public Class ViewTests
             Run(Sub() Key(gMainForm, k))
             Assert.Equal(AscW(k) - AscW("4"c), Tab())
         Next
-        Answer(Of PrefsDlg)(Sub(d) d.btnPrefsCancel.PerformClick())
+        Answer(Of PrefsDlg)(Sub(d) Click(d.btnPrefsCancel))
         Run(Sub() Key(gMainForm, "1"c))
         Assert.Contains("PrefsDlg", SeenText())
         Run(Sub() gMainForm.dgScanBuffers.CurrentCell = New DataGridCell(2, 0))
