@@ -34,7 +34,7 @@ Partial Class Gps_PT_Frm
         Me.tbxLon = New System.Windows.Forms.TextBox
         Me.lblAlt = New System.Windows.Forms.Label
         Me.tbxAlt = New System.Windows.Forms.TextBox
-        Me.SatPicture = New System.Windows.Forms.PictureBox
+        Me.SatPicture = New System.Windows.Forms.Panel
         Me.pnlSat = New System.Windows.Forms.Panel
         Me.lblSNR = New System.Windows.Forms.Label
         Me.pnlFixClor = New System.Windows.Forms.Panel
@@ -340,7 +340,7 @@ Partial Class Gps_PT_Frm
     Friend WithEvents lblAlt As System.Windows.Forms.Label
     Friend WithEvents tbxAlt As System.Windows.Forms.TextBox
 
-    Friend WithEvents SatPicture As System.Windows.Forms.PictureBox
+    Friend WithEvents SatPicture As System.Windows.Forms.Panel
     Friend WithEvents pnlSat As System.Windows.Forms.Panel
 
     Friend WithEvents lblSNR As System.Windows.Forms.Label
