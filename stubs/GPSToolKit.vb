@@ -148,7 +148,7 @@ Namespace SciCom.GPSToolKit
         Public Event GPSDisconnected(ByVal sender As Object, ByVal e As EventArgs)
 
         ''' <summary>Seconds without a sentence after which GPSDisconnected is raised.</summary>
-        Public DisconnectSeconds As Integer = 5
+        Private Const DisconnectSeconds As Integer = 5
 
         Private myPort As OpenNETCF.IO.Serial.Port
         Private myContext As SynchronizationContext

@@ -8,8 +8,6 @@ Namespace OpenNETCF.IO
     Public Class StorageCard
         Public Class DiskFreeSpace
             Public FreeBytesAvailable As Long
-            Public TotalBytes As Long
-            Public TotalFreeBytes As Long
         End Class
 
         ''' <summary>Free space of the drive that holds the folder; with no folder, as the platform
@@ -19,8 +17,6 @@ Namespace OpenNETCF.IO
             Dim drive As New DriveInfo(Path.GetPathRoot(Path.GetFullPath(directoryName)))
             Dim space As New DiskFreeSpace
             space.FreeBytesAvailable = drive.AvailableFreeSpace
-            space.TotalBytes = drive.TotalSize
-            space.TotalFreeBytes = drive.TotalFreeSpace
             Return space
         End Function
     End Class

@@ -73,11 +73,6 @@ Namespace OpenNETCF.IO.Serial
             myName = PortName.TrimEnd(":"c).ToUpperInvariant()
         End Sub
 
-        ''' <summary>The host:port that the setting named after this port gives, or Nothing.</summary>
-        Public Shared Function Address(ByVal PortName As String) As String
-            Return Environment.GetEnvironmentVariable(PortName.TrimEnd(":"c).ToUpperInvariant())
-        End Function
-
         ''' <summary>True while a peer is on the line.</summary>
         Friend ReadOnly Property Connected() As Boolean
             Get
@@ -93,7 +88,7 @@ Namespace OpenNETCF.IO.Serial
 
         Public Function Open() As Boolean
             If myOpen Then Return True
-            Dim target As String = Address(myName)
+            Dim target As String = Environment.GetEnvironmentVariable(myName)
             If String.IsNullOrEmpty(target) Then
                 Throw New CommPortException("No setting " & myName & " (host:port) for this port")
             End If
