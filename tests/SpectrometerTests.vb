@@ -35,6 +35,10 @@ Public Class SpectrometerTests
         Return Run(Function() gMainForm.dgScanBuffers(gCurrentScanBufferID, column).ToString())
     End Function
 
+    Private Function LogLines() As String()
+        Return myDevice.LogText().Split(ChrW(10))
+    End Function
+
     Private Sub SetPreferences(ByVal change As Action(Of PrefsDlg))
         Answer(Of PrefsDlg)(Sub(d)
                                 change(d)
@@ -101,10 +105,10 @@ Public Class SpectrometerTests
     Public Sub OptimizeIntegrationProbesAt4msAndSendsTheNewTime()
         Run(Sub() gMainForm.miExecuteITime.PerformClick())
         Dim newTime As Integer = Run(Function() gIntegTime)
+        WaitUntil(Function() LogLines().Last().StartsWith("parameters IT=" & newTime & " "))
         Dim log As String = myDevice.LogText()
         Assert.Contains("parameters IT=40 SPA=1", log)
         Assert.Contains("scan IT=40 SPA=1", log.Substring(log.LastIndexOf("parameters IT=40 SPA=1")))
-        Assert.EndsWith("IT=" & newTime, log.Substring(0, log.LastIndexOf(" SPA=")))
         Assert.NotEqual(40, newTime)
         Assert.Contains("New integration time of " & newTime / 10 & "ms", SeenText())
     End Sub
@@ -112,9 +116,9 @@ Public Class SpectrometerTests
     <Fact>
     Public Sub AutoIntegrationBeforeScanProbesFirst()
         SetPreferences(Sub(d) d.cbxAutoExposure.Checked = True)
-        Dim mark As Integer = myDevice.Log.Count
+        Dim mark As Integer = LogLines().Length
         Run(Sub() gMainForm.miExecuteScan.PerformClick())
-        Dim after As String = String.Join(vbLf, myDevice.Log.Skip(mark))
+        Dim after As String = String.Join(vbLf, LogLines().Skip(mark))
         Assert.StartsWith("parameters IT=40 SPA=1", after)
         Assert.Contains("scan IT=" & Run(Function() gIntegTime), after.Substring(after.IndexOf("scan IT=40") + 10))
         Run(Sub() gDoITOnScan = False)
@@ -127,10 +131,11 @@ Public Class SpectrometerTests
                            d.udSPA.Value = 3
                            d.rbHiPulse.Checked = True
                        End Sub)
-        Assert.True(myDevice.LogText().Contains("parameters IT=1230 SPA=3"), SeenText() & " IT=" & Run(Function() gIntegTime) & " req=" & Run(Function() gReqIntTime) & " spa=" & Run(Function() gNumToAverage) & " trig=" & Run(Function() gOutTriggerMode))
-        Dim mark As Integer = myDevice.Log.Count
+        ' The program does not wait until the device has taken the parameters.
+        WaitUntil(Function() myDevice.LogText().Contains("parameters IT=1230 SPA=3"))
+        Dim mark As Integer = LogLines().Length
         Run(Sub() gMainForm.miExecuteScan.PerformClick())
-        Dim after As List(Of String) = myDevice.Log.Skip(mark).ToList()
+        Dim after As List(Of String) = LogLines().Skip(mark).ToList()
         Assert.StartsWith("trigger high", after(0))
         Assert.StartsWith("trigger low", after(1))
         Assert.StartsWith("scan IT=1230 SPA=3", after(2))
