@@ -35,10 +35,6 @@ Public Class SpectrometerTests
         Return Run(Function() gMainForm.dgScanBuffers(gCurrentScanBufferID, column).ToString())
     End Function
 
-    Private Function LogLines() As String()
-        Return myDevice.LogText().Split(ChrW(10))
-    End Function
-
     Private Sub SetPreferences(ByVal change As Action(Of PrefsDlg))
         Answer(Of PrefsDlg)(Sub(d)
                                 change(d)
@@ -105,7 +101,7 @@ Public Class SpectrometerTests
     Public Sub OptimizeIntegrationProbesAt4msAndSendsTheNewTime()
         Run(Sub() gMainForm.miExecuteITime.PerformClick())
         Dim newTime As Integer = Run(Function() gIntegTime)
-        WaitUntil(Function() LogLines().Last().StartsWith("parameters IT=" & newTime & " "))
+        WaitUntil(Function() myDevice.LogLines().Last().StartsWith("parameters IT=" & newTime & " "))
         Dim log As String = myDevice.LogText()
         Assert.Contains("parameters IT=40 SPA=1", log)
         Assert.Contains("scan IT=40 SPA=1", log.Substring(log.LastIndexOf("parameters IT=40 SPA=1")))
@@ -116,9 +112,9 @@ Public Class SpectrometerTests
     <Fact>
     Public Sub AutoIntegrationBeforeScanProbesFirst()
         SetPreferences(Sub(d) d.cbxAutoExposure.Checked = True)
-        Dim mark As Integer = LogLines().Length
+        Dim mark As Integer = myDevice.LogLines().Length
         Run(Sub() gMainForm.miExecuteScan.PerformClick())
-        Dim after As String = String.Join(vbLf, LogLines().Skip(mark))
+        Dim after As String = String.Join(vbLf, myDevice.LogLines().Skip(mark))
         Assert.StartsWith("parameters IT=40 SPA=1", after)
         Assert.Contains("scan IT=" & Run(Function() gIntegTime), after.Substring(after.IndexOf("scan IT=40") + 10))
         Run(Sub() gDoITOnScan = False)
@@ -133,9 +129,9 @@ Public Class SpectrometerTests
                        End Sub)
         ' The program does not wait until the device has taken the parameters.
         WaitUntil(Function() myDevice.LogText().Contains("parameters IT=1230 SPA=3"))
-        Dim mark As Integer = LogLines().Length
+        Dim mark As Integer = myDevice.LogLines().Length
         Run(Sub() gMainForm.miExecuteScan.PerformClick())
-        Dim after As List(Of String) = LogLines().Skip(mark).ToList()
+        Dim after As List(Of String) = myDevice.LogLines().Skip(mark).ToList()
         Assert.StartsWith("trigger high", after(0))
         Assert.StartsWith("trigger low", after(1))
         Assert.StartsWith("scan IT=1230 SPA=3", after(2))

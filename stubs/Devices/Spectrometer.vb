@@ -18,8 +18,8 @@ Namespace Devices
         ''' <summary>Raw housekeeping words in channel B pixels 248-253: battery, aux 1-4, temperature.</summary>
         Public Shared ReadOnly Housekeeping As Integer() = {759, 11, 22, 33, 44, 102}
 
-        ''' <summary>What the device received, one line each, oldest first.</summary>
-        Public ReadOnly Log As New List(Of String)
+        ' What the device received, one line each, oldest first; read through LogLines.
+        Private ReadOnly myLog As New List(Of String)
         ''' <summary>True while the sensor is covered: scans return only the dark level.</summary>
         Public Covered As Boolean
         Public IntegrationTime As Integer = 2000
@@ -49,15 +49,19 @@ Namespace Devices
             End SyncLock
         End Sub
 
-        Public Function LogText() As String
-            SyncLock Log
-                Return String.Join(vbLf, Log)
+        Public Function LogLines() As String()
+            SyncLock myLog
+                Return myLog.ToArray()
             End SyncLock
         End Function
 
+        Public Function LogText() As String
+            Return String.Join(vbLf, LogLines())
+        End Function
+
         Private Sub Note(ByVal line As String)
-            SyncLock Log
-                Log.Add(line)
+            SyncLock myLog
+                myLog.Add(line)
             End SyncLock
             Console.WriteLine("spectrometer: " & line)
         End Sub
