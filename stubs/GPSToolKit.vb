@@ -243,7 +243,7 @@ Namespace SciCom.GPSToolKit
         End Sub
 
         ''' <summary>True when the sentence is "$...*hh" and hh is the XOR of the characters between.</summary>
-        Public Shared Function ChecksumOk(ByVal sentence As String) As Boolean
+        Private Shared Function ChecksumOk(ByVal sentence As String) As Boolean
             Dim star As Integer = sentence.LastIndexOf("*"c)
             If Not sentence.StartsWith("$") OrElse star < 0 OrElse star + 3 > sentence.Length Then Return False
             Dim sum As Integer = 0

@@ -6,8 +6,8 @@ Public Class ProcessDataFixture
     Public Sub New()
         StartProgram()
         ReadData(WriteSpu("dark.spu", Function(i) 0, Function(i) 0))
-        First = ReadData(WriteSpu("first.spu", Function(i) 100 + i, Function(i) 200))
-        Second = ReadData(WriteSpu("second.spu", Function(i) i Mod 4, Function(i) 50))
+        First = ReadData(WriteSpu("first.spu", AddressOf FirstB, Function(i) 200))
+        Second = ReadData(WriteSpu("second.spu", AddressOf SecondB, Function(i) 50))
         ' The Scan Buffers tab: the Scan Graphs chart, when painted, reloads the shared spectra slots.
         Run(Sub() gMainForm.tcMain.SelectedIndex = 0)
     End Sub

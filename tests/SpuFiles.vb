@@ -36,17 +36,22 @@ Public Module SpuFiles
 
     ''' <summary>A tap on a control at (x, y), as the pen gives it.</summary>
     Public Sub Tap(ByVal target As Control, ByVal x As Integer, ByVal y As Integer)
-        GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+        Raise(target, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
     End Sub
 
     ''' <summary>A click on a control, as the pen gives it (PerformClick skips a control that Mono
     ''' does not count as selectable).</summary>
     Public Sub Click(ByVal target As Control)
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {EventArgs.Empty})
+        Raise(target, "OnClick", EventArgs.Empty)
     End Sub
 
     ''' <summary>A key typed on the form, as its OnKeyPress receives it.</summary>
     Public Sub Key(ByVal target As Control, ByVal c As Char)
-        GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {New KeyPressEventArgs(c)})
+        Raise(target, "OnKeyPress", New KeyPressEventArgs(c))
+    End Sub
+
+    ''' <summary>Calls the control's protected On... method, as the window's own input would.</summary>
+    Private Sub Raise(ByVal target As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
     End Sub
 End Module
