@@ -62,6 +62,16 @@ Public Class ProcessDataTests
         Return title
     End Function
 
+    ''' <summary>Answers the next Transform dialog with these factors and OK.</summary>
+    Private Shared Sub AnswerTransform(ByVal a As String, ByVal b As String, ByVal c As String)
+        Answer(Of TransDlgForm)(Sub(t)
+                                    t.ABox.Text = a
+                                    t.BBox.Text = b
+                                    t.CBox.Text = c
+                                    Click(t.btnTransDlgOk)
+                                End Sub)
+    End Sub
+
     <Fact>
     Public Sub AddSubtractMultiplyDivideComputePointByPoint()
         Dim dlg As BiFileMathDlg = OpenMath(gMainForm.miProcessAdd)
@@ -79,6 +89,10 @@ Public Class ProcessDataTests
             Run(Sub() dlg.rbFile2Reference.Checked = True)
             Press(dlg.btnMath2Devide)
             Assert.Equal(CSng(ProcessDataFixture.FirstB(4) / 50), Result(4))
+            ' Ch B / Ch A of the first buffer over the second buffer's Ch A.
+            Run(Sub() dlg.rbFile1Reflectance.Checked = True)
+            Press(dlg.btnMath2Devide)
+            Assert.Equal(ProcessDataFixture.FirstB(4) / 200 / 50, Result(4), 6)
         Finally
             Run(Sub() dlg.Close())
         End Try
@@ -94,15 +108,18 @@ Public Class ProcessDataTests
                                 End Sub)
         Run(Sub() Click(dlg.btnMath2Trans))
         Assert.Contains("Factor A must be a number.", SeenText())
-        Answer(Of TransDlgForm)(Sub(t)
-                                    t.ABox.Text = "2"
-                                    t.BBox.Text = "3"
-                                    t.CBox.Text = "1.5"
-                                    Click(t.btnTransDlgOk)
-                                End Sub)
+        AnswerTransform("2", "3", "1.5")
         Try
             Assert.Equal("Math operation result", Press(dlg.btnMath2Trans))
             Assert.Equal(CSng(2 * ProcessDataFixture.FirstB(9) + 3 * ProcessDataFixture.SecondB(9) + 1.5), Result(9))
+            ' The first buffer's Ch A plus 100 times the second buffer's Ch B / Ch A.
+            Run(Sub()
+                    dlg.rbFile1Reference.Checked = True
+                    dlg.rbFile2Reflectance.Checked = True
+                End Sub)
+            AnswerTransform("1", "100", "0")
+            Press(dlg.btnMath2Trans)
+            Assert.Equal(200 + 100 * ProcessDataFixture.SecondB(9) / 50, Result(9), 4)
         Finally
             Run(Sub() dlg.Close())
         End Try
@@ -129,20 +146,29 @@ Public Class ProcessDataTests
         Assert.Equal(CSng((ProcessDataFixture.FirstB(10) / 200 + ProcessDataFixture.SecondB(10) / 50) / 2), Run(Function() DataArray(2, 10)), 5)
     End Sub
 
+    ''' <summary>Opened over the Scan Graphs tab, whose chart is painted while the result shows.</summary>
     <Fact>
     Public Sub DerivativeOfCurrentBufferWithCursor()
         Dim marker As Integer = 0
+        Dim drawn As Single = 0
         Answer(Of GraphDlg)(Sub(g)
+                                gMainForm.pbScanChart.Refresh()
+                                drawn = DataArray(gnMainViewSpectraNumber, 50)
                                 Tap(g.pbxMathResult, 100, 50)
                                 marker = gMarkerActive
                                 Key(g, ChrW(27))
                             End Sub)
-        Run(Sub()
-                gMainForm.dgScanBuffers.CurrentRowIndex = myData.First
-                gMainForm.miProcessDerivative.PerformClick()
-            End Sub)
+        Try
+            Run(Sub()
+                    gMainForm.tcMain.SelectedIndex = 1
+                    gMainForm.dgScanBuffers.CurrentRowIndex = myData.First
+                    gMainForm.miProcessDerivative.PerformClick()
+                End Sub)
+        Finally
+            Run(Sub() gMainForm.tcMain.SelectedIndex = 0)
+        End Try
         Assert.Contains("Derivative of Buffer ID: " & myData.First, SeenText())
         Assert.Equal(-1, marker)
-        Assert.Equal(1 / 3.3, Run(Function() DataArray(0, 50)), 3)
+        Assert.Equal(1 / 3.3, drawn, 3)
     End Sub
 End Class

@@ -159,11 +159,27 @@ Public Class ViewTests
         Answer(Of PrefsDlg)(Sub(d) Click(d.btnPrefsCancel))
         Run(Sub() Key(gMainForm, "1"c))
         Assert.Contains("PrefsDlg", SeenText())
-        Run(Sub() gMainForm.dgScanBuffers.CurrentCell = New DataGridCell(2, 0))
-        Dim before As String = Run(Function() gMainForm.dgScanBuffers(2, 2).ToString())
-        Run(Sub() Key(gMainForm, "8"c))
-        Assert.NotEqual(before, Run(Function() gMainForm.dgScanBuffers(2, 2).ToString()))
+        Run(Sub()
+                gMainForm.Activate()
+                gMainForm.dgScanBuffers.Focus()
+                gMainForm.dgScanBuffers.CurrentCell = New DataGridCell(1, 0)
+            End Sub)
+        Dim before As String = Run(Function() gMainForm.dgScanBuffers(1, 2).ToString())
+        Run(Sub() Key(gMainForm.dgScanBuffers, "8"c))
+        Assert.NotEqual(before, Run(Function() gMainForm.dgScanBuffers(1, 2).ToString()))
+        ' Key 8 moved on to buffer 2; the next key goes to what has the focus now, not into a cell.
+        Run(Sub() Key(FocusedControl(gMainForm), "5"c))
+        Assert.Equal(1, Tab())
     End Sub
+
+    Private Shared Function FocusedControl(ByVal parent As Control) As Control
+        For Each c As Control In parent.Controls
+            If c.Focused Then Return c
+            Dim inner As Control = FocusedControl(c)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
 
     <Fact>
     Public Sub BacklightTogglesCheckAndRegistrySettings()

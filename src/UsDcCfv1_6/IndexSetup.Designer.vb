@@ -508,6 +508,7 @@ Partial Class IndexSetup
         '
         'IndexSetup
         '
+        Me.ClientSize = New System.Drawing.Size(632, 424)
         Me.Controls.Add(Me.tcIndex)
         Me.Controls.Add(Me.btnOK)
         Me.Controls.Add(Me.btnCancel)

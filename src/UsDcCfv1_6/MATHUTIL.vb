@@ -649,6 +649,7 @@ Module MATHUTIL
         scanForm.Text = "Average Reflectance"
         scanForm.ShowDialog()
         processing = 0
+        gMainForm.pbScanChart.Invalidate()
         ' The view flags and marker are restored after the modal chart closes. The chart was shown
         ' with reflectance, absorbance and Ch1 views off.
         gViewReflectanceOn = viewReflectanceOn
@@ -736,7 +737,7 @@ Module MATHUTIL
             Select Case Spectra(1).SpectraType
                 ' The first type chooses how operand A is read and the second how operand B is
                 ' read. Type 1 is read as Data/Ref, type 2 as raw Data, and other types as the
-                ' RefArray row. When A is type 1, B is always read from DataArray.
+                ' RefArray row.
                 Case 1
                     Select Case Spectra(2).SpectraType
                         Case 1
@@ -744,7 +745,7 @@ Module MATHUTIL
                         Case 2
                             DoOperationReflFirstOp(DataArray, DataArray)
                         Case Else    'ABSORBANCE or TRANSMISSION
-                            DoOperationReflFirstOp(DataArray, DataArray)
+                            DoOperationReflFirstOp(DataArray, RefArray)
                     End Select
                 Case 2
                     Select Case Spectra(2).SpectraType
@@ -783,6 +784,7 @@ Module MATHUTIL
                 scanForm.Text = "Math operation result"
                 scanForm.ShowDialog()
                 processing = 0
+                gMainForm.pbScanChart.Invalidate()
                 gViewReflectanceOn = viewReflectanceOn
                 gViewAbsorbanceOn = viewAbsorbanceOn
                 gViewCh1 = viewCh1
@@ -939,7 +941,7 @@ Module MATHUTIL
                 Next Index
             Case 4 ' A / B
                 For Index = 0 To Spectra(gnSPCNum).NumPoints - 1
-                    If DataArray(2, Index) <> 0.0 Then
+                    If Array2(2, Index) <> 0.0 Then
                         DataArray(gnSPCNum, Index) = Array1(1, Index) / RefArray(1, Index) / Array2(2, Index)
                     Else
                         DataArray(gnSPCNum, Index) = 1.0
@@ -1013,7 +1015,7 @@ Module MATHUTIL
                     Next Index
                 End If
                 For Index = 0 To Spectra(gnSPCNum).NumPoints - 1
-                    DataArray(gnSPCNum, Index) = gTransFormA * DataArray(1, Index) + gTransFormB * DataArray(2, Index) / RefArray(2, Index) + gTransFormC
+                    DataArray(gnSPCNum, Index) = gTransFormA * Array1(1, Index) + gTransFormB * DataArray(2, Index) / RefArray(2, Index) + gTransFormC
                     WaveArray(gnSPCNum, Index) = WaveArray(1, Index)
                     RefArray(gnSPCNum, Index) = 1.0
                 Next Index

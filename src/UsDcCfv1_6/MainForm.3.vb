@@ -346,6 +346,7 @@ Partial Public Class MainForm
         '
         Me.dgScanBuffers.BackgroundColor = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
 
+        Me.dgScanBuffers.ReadOnly = True
         Me.dgScanBuffers.Location = New System.Drawing.Point(8, 8)
         Me.dgScanBuffers.Name = "dgScanBuffers"
         Me.dgScanBuffers.Size = New System.Drawing.Size(608, 300)

@@ -87,6 +87,13 @@ Partial Public Class MainForm
         gScanData = New ScansData
         dgScanBuffers.DataSource = gScanData.GetScansDT
         gScanData.AddCustomDataTableStyle(dgScanBuffers)
+        ' The table is read-only, but its cells' edit boxes still take the focus: keys typed there
+        ' are shortcuts too.
+        For Each column As DataGridTextBoxColumn In dgScanBuffers.TableStyles(0).GridColumnStyles
+            AddHandler column.TextBox.KeyPress, AddressOf dgScanBuffers_KeyPress
+        Next
+        ' A value the program writes into the current row stays pending there; it shows at once.
+        AddHandler gScanData.GetScansDT.ColumnChanged, Sub() dgScanBuffers.Invalidate()
 
         ' allocate class which handles solutions
         gKineticsData = New KineticsData
@@ -545,6 +552,10 @@ Partial Public Class MainForm
         Dim scanDataAL As ArrayList = gScanData.GetScansAL
         Dim scanData As ScansData.ScanObject
         Dim RCFData As ScansData.ScanObject
+
+        ' While a GraphDlg shows a result from the shared spectra slots, they are left alone; the
+        ' chart is drawn again when it closes.
+        If processing Then Exit Sub
 
         ' The stored Graphics belongs to this paint event only, so code that draws through gGrfx
         ' is valid only while this handler runs.

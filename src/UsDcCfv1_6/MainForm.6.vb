@@ -327,6 +327,7 @@ Partial Public Class MainForm
             acqFrm.ShowDialog()
 
             processing = 0
+            pbScanChart.Invalidate()
             gViewReflectanceOn = tmpRoption
             gViewAbsorbanceOn = tmpAoption
             gViewCh1 = tmpCH1

@@ -310,6 +310,7 @@ Partial Class PrefsDlg
         '
         'PrefsDlg
         '
+        Me.ClientSize = New System.Drawing.Size(636, 424)
         Me.Controls.Add(Me.rbOneScan)
         Me.Controls.Add(Me.rbAutoScan)
         Me.Controls.Add(Me.lblAutoScanInterval)
