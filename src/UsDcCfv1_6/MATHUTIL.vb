@@ -996,7 +996,7 @@ Module MATHUTIL
                 Next Index
             Case 4 ' A / B
                 For Index = 0 To Spectra(gnSPCNum).NumPoints - 1
-                    If DataArray(2, Index) <> 0.0 Then
+                    If Array2(2, Index) <> 0.0 Then
                         DataArray(gnSPCNum, Index) = Array1(1, Index) / (Array2(2, Index) / RefArray(2, Index))
                     Else
                         DataArray(gnSPCNum, Index) = 1.0
@@ -1015,7 +1015,7 @@ Module MATHUTIL
                     Next Index
                 End If
                 For Index = 0 To Spectra(gnSPCNum).NumPoints - 1
-                    DataArray(gnSPCNum, Index) = gTransFormA * Array1(1, Index) + gTransFormB * DataArray(2, Index) / RefArray(2, Index) + gTransFormC
+                    DataArray(gnSPCNum, Index) = gTransFormA * Array1(1, Index) + gTransFormB * Array2(2, Index) / RefArray(2, Index) + gTransFormC
                     WaveArray(gnSPCNum, Index) = WaveArray(1, Index)
                     RefArray(gnSPCNum, Index) = 1.0
                 Next Index
