@@ -61,7 +61,7 @@ Module ACQUIRE
     End Sub
 
     ''' <summary>
-    ''' The data loop runs over the destination's NumPoints as it stands before the call.
+    ''' The data loop runs over the source's NumPoints.
     ''' CopySpectraTypeExcludeData sets NumPoints afterwards.
     ''' </summary>
     Public Sub CopySpectraType(ByRef SPCSource As Int16, ByRef SPCDest As Int16)
@@ -71,7 +71,7 @@ Module ACQUIRE
         'will not affect spectrum 1.
 
         'First copy the xandy data
-        For i As Int16 = 0 To (Spectra(SPCDest).NumPoints - 1)
+        For i As Int16 = 0 To (Spectra(SPCSource).NumPoints - 1)
             ' Copies the values, so later changes to one row do not touch the other.
             DataArray(SPCDest, i) = DataArray(SPCSource, i)
         Next i
@@ -159,7 +159,8 @@ Module ACQUIRE
         Dim temp, temp2 As Single
         Dim Waveindex As Int16
         Dim Watchdogtimer As Int16
-        Dim harmslope, Byte2, byte1, slope, Byte1_2 As Int16
+        Dim harmslope, byte1, Byte1_2 As Int16
+        Dim slope, Byte2 As Int32
 
         Dim StringMsg As String
 
@@ -248,8 +249,8 @@ Module ACQUIRE
                 For Waveindex = 1 To CBCount - 2
                     ' Only points below 3000 counts are checked for spikes.
                     If (temparray(Waveindex) < 3000) Then  'Removed 2 for tests
-                        slope = CShort(temparray(Waveindex) - temparray(Waveindex - 1))
-                        Byte2 = CShort(temparray(Waveindex) - temparray(Waveindex + 1))
+                        slope = CInt(temparray(Waveindex) - temparray(Waveindex - 1))
+                        Byte2 = CInt(temparray(Waveindex) - temparray(Waveindex + 1))
                         ' A spike is a point more than 30 counts above, or more than 30 counts
                         ' below, both of its neighbours.
                         If (slope > 30 And Byte2 > 30) Or (slope < -30 And Byte2 < -30) Then
@@ -262,6 +263,8 @@ Module ACQUIRE
             End If
         Catch ex As Exception
             StringMsg = String.Format("SerialAcq: {0}", ex.Message)
+            DebugLogWriteLine(StringMsg, ETrace.eBreif)
+            gShowSpectra = False
         End Try
     End Sub
 
@@ -411,6 +414,7 @@ Module ACQUIRE
                     Catch ex2 As Exception
                         strMsg = String.Format("ReadBytes.FWLoad: error sending S19={0}", Err.Description)
                         DebugLogWriteLine(strMsg, ETrace.eBreif)
+                        gnBadConnection = -1
                     Finally
                         If Not IsNothing(BladeApp) Then
                             BladeApp.Close()
@@ -472,6 +476,8 @@ Module ACQUIRE
                 SerialPort.Output = TempBuf
                 ' Packing restarts at index 0 of gPackedByteArray.
                 gScanBytesReceived = 0
+                gNexBin = 0
+                gNexByte = 0
                 t2 = DateTime.Now
 
                 'Changed TO from 3000 to 5000 12/12/06
@@ -1348,6 +1354,7 @@ Module ACQUIRE
                     ' After a port error it waits 100 ms, and the scan fails once 16 acks have
                     ' been sent.
                     If serError Then
+                        Interlocked.Exchange(gSerialErrors, 0)
                         System.Threading.Thread.Sleep(100)
                         If bunchIndex = 16 Then respStat = ESerialRspStatus.eError
                     Else
@@ -1573,16 +1580,19 @@ Module ACQUIRE
 
                 'Add whatever's in pComArrayList to current transfer queue
                 Monitor.Enter(pComArrayList)
-                bufPopCt = pComArrayList.Count
-                For arrayCount = 0 To (bufPopCt - 1)
-                    TempBuf = CType(pComArrayList.Item(0), Byte())
-                    pComArrayList.RemoveAt(0)
-                    copyLen = TempBuf.Length
-                    ' Copies the whole arrival, with no check against the space left in transQLen.
-                    System.Array.Copy(TempBuf, 0, transQLen, QueueLength, copyLen)
-                    QueueLength = QueueLength + copyLen
-                Next arrayCount
-                Monitor.Exit(pComArrayList)
+                Try
+                    bufPopCt = pComArrayList.Count
+                    For arrayCount = 0 To (bufPopCt - 1)
+                        TempBuf = CType(pComArrayList.Item(0), Byte())
+                        pComArrayList.RemoveAt(0)
+                        copyLen = TempBuf.Length
+                        ' Copies the whole arrival, with no check against the space left in transQLen.
+                        System.Array.Copy(TempBuf, 0, transQLen, QueueLength, copyLen)
+                        QueueLength = QueueLength + copyLen
+                    Next arrayCount
+                Finally
+                    Monitor.Exit(pComArrayList)
+                End Try
 
                 'Check for error conditions then return
                 If (DateTime.Compare(t1, t2) > 0) Or gSerialErrors Then
@@ -1670,7 +1680,7 @@ Module ACQUIRE
         Dim aMsgForm As New MsgBanner
 
 
-        ' Set True before anything else. It is cleared at the end only when gnBadConnection is -1.
+        ' Set True before anything else. It is cleared at the end when gnBadConnection is -1 or the load did not complete.
         gDetectorInited = True 'let program know an init (BAD WORD) is being tried..THIS REALLY NEEDS SOME ATTENTION AND A CHANGING OF WORDS LIKE INIT NEED SCANNED AND ETC...
 
         Try
@@ -1730,7 +1740,7 @@ Module ACQUIRE
                 droppedChars = CShort(droppedChars + 1)
             Loop Until droppedChars > 9
 
-            If (droppedChars = 9) And Not SerialPort.IsOpen Then
+            If (droppedChars > 9) And Not SerialPort.IsOpen Then
                 Dim strTemp2 As String = "Failed to open serial port."
                 MsgBox(strTemp2, MsgBoxStyle.OKOnly + MsgBoxStyle.Critical, "UniSpec")
                 DebugLogWriteLine("InitSpect: " & strTemp2, ETrace.eBreif)
@@ -1848,8 +1858,8 @@ Module ACQUIRE
                             'data from the PC is echoed back to the terminal
                             CAL_Clear()
                         Next
-                        ' The load stops after the line equal to this literal.
-                        If strTemp = "S804000000FB" Then Exit Do
+                        ' The load stops after the line equal to this literal, or at the end of the file.
+                        If IsNothing(strTemp) OrElse strTemp = "S804000000FB" Then Exit Do
                     Loop
                 Catch ex As Exception
                     Dim strMsg As String
@@ -1888,8 +1898,8 @@ Module ACQUIRE
                             SerialPort.Output = TempBuf
                         End If
                         System.Threading.Thread.Sleep(500) 'gives android time to boot NO CODE IN PLACE YET
-                        ' Sends the current global settings to channel A.
-                        SendScanParameters(CShort(gIntegTime), gNumToAverage, gIntensity, 0, 10, 1)
+                        ' Sends the requested settings to channel A.
+                        SendScanParameters(aIT, aSPA, aIntensity, aScanNun, aInterval, aRA)
                     End If
 
                 End If
@@ -1989,7 +1999,7 @@ Module ACQUIRE
                         CAL_Clear()
                     Next
                     ' The same end line as the master file ends the slave load.
-                    If strTemp = "S804000000FB" Then Exit Do
+                    If IsNothing(strTemp) OrElse strTemp = "S804000000FB" Then Exit Do
 
                 Loop
             Catch ex2 As Exception
@@ -2027,8 +2037,8 @@ Module ACQUIRE
                         SerialPort.Output = TempBuf
                     End If
 
-                    ' Sends the current global settings to channel B.
-                    SendScanParameters(CShort(gIntegTime), gNumToAverage, gIntensity, 0, 10, 1)
+                    ' Sends the requested settings to channel B.
+                    SendScanParameters(aIT, aSPA, aIntensity, aScanNun, aInterval, aRA)
                     ' "Z" is the last byte of the sequence, and success is only set after it is
                     ' written.
                     TempBuf(0) = CByte(Asc("Z"))
@@ -2056,7 +2066,7 @@ Module ACQUIRE
 ' Early exits land here with the cursor still showing as busy. It is reset below.
 InitExit2:
         ' Clearing gDetectorInited makes the next scan retry the full load.
-        If gnBadConnection = -1 Then
+        If gnBadConnection = -1 OrElse Not aReturnVal Then
             gDetectorInited = False  'Command the system to try init again
             aReturnVal = False
         End If
@@ -2653,7 +2663,8 @@ DoneDS:
 
         Try
             If Not IsNothing(SerialPortExternal) Then
-                RemoveHandler SerialPort.DataReceived, AddressOf PassThru_DataReceivedExternal
+                RemoveHandler SerialPortExternal.DataReceived, AddressOf PassThru_DataReceivedExternal
+                RemoveHandler SerialPort.DataReceived, AddressOf PassThru_DataReceivedInternal
                 If SerialPortExternal.IsOpen Then
                     SerialPortExternal.Close()
                 End If
