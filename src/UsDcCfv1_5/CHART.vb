@@ -125,8 +125,8 @@ Module CHART
             mine = 0
             k = 0
             ' Reflectance view applies only to spectra 0-7 that are not flagged ReflectanceOff. It
-            ' plots Data/Ref, or in absorbance view log(Ref/Data) / 2.306. Example: Ref 100, Data
-            ' 10 gives ln(10) / 2.306 = 0.9985.
+            ' plots Data/Ref, or in absorbance view log10(Ref/Data). Example: Ref 100, Data 10
+            ' gives 1.
             If (gViewReflectanceOn And (aSPCNum <= 7) And Not (Spectra(aSPCNum).ReflectanceOff)) Then
 
                 If Not gViewAbsorbanceOn Then
@@ -160,8 +160,8 @@ Module CHART
                     If DataArray(aSPCNum, gLowerEle) <> 0 Then
                         zmin = RefArray(aSPCNum, gLowerEle) / DataArray(aSPCNum, gLowerEle)
                         zmax = RefArray(aSPCNum, gLowerEle) / DataArray(aSPCNum, gLowerEle)
-                        If zmin > 0 Then zmin = CSng(Math.Log(zmin) / 2.306)
-                        If zmax > 0 Then zmax = CSng(Math.Log(zmax) / 2.306)
+                        If zmin > 0 Then zmin = CSng(Math.Log10(zmin))
+                        If zmax > 0 Then zmax = CSng(Math.Log10(zmax))
                     Else
                         zmin = 0
                         zmax = 0
@@ -170,7 +170,7 @@ Module CHART
                         If DataArray(aSPCNum, j) <> 0 Then
                             z = RefArray(aSPCNum, j) / DataArray(aSPCNum, j)
                             If z > 0 Then
-                                z = CSng(Math.Log(z) / 2.306)
+                                z = CSng(Math.Log10(z))
                             Else
                                 z = 0
                             End If
@@ -294,7 +294,7 @@ Module CHART
                         If DataArray(aSPCNum, i) <> 0.0 Then
                             ratio = RefArray(aSPCNum, i) / DataArray(aSPCNum, i)
                             If ratio > 0 Then
-                                ratio = CSng(Math.Log(ratio) / 2.306)
+                                ratio = CSng(Math.Log10(ratio))
                             Else
                                 ratio = 0
                             End If
@@ -413,7 +413,7 @@ Module CHART
 
             'create a line segment and draw it connecting the datapoints
             '       the datapoint i given by (X:i,ValY(i)) (X:i+1,ValY(i+1))
-            gEndElement = 247
+            If gEndElement > 247 Then gEndElement = 247
             For i = gStartElement To gEndElement - 1
                 aGraphicContext.DrawLine(Pn, CInt((i * gPixPerElement) + gLeftGridPosMinusOffset), CInt(ValY(i)), CInt(((i + 1) * gPixPerElement) + gLeftGridPosMinusOffset), CInt(ValY((i + 1))))
             Next i
