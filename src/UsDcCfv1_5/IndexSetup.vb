@@ -110,6 +110,7 @@ Public Class IndexSetup
             Do While lbxBands.Items.Count > 0
                 lbxBands.Items.RemoveAt(0)
             Loop
+            gIndexVal.NumBands = 0
             ReDim Preserve gBandStartArray(gIndexVal.NumBands)
             ReDim Preserve gBandEndArray(gIndexVal.NumBands)
         End If
