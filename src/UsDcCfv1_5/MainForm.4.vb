@@ -106,10 +106,9 @@ Partial Public Class MainForm
         Dim mySystemTime As New SYSTEMTIME
         Bitsy.GetLocalTime(mySystemTime)
         Dim dt1 As Date = Now()
-        ' dt2 carries whole seconds only, so any fraction of a second in dt1 counts as a
-        ' difference and causes a reset.
+        ' dt2 carries whole seconds only, so dt1 is compared at whole seconds as well.
         Dim dt2 As New Date(CInt(mySystemTime.wYear), CInt(mySystemTime.wMonth), CInt(mySystemTime.wDay), CInt(mySystemTime.wHour), CInt(mySystemTime.wMinute), CInt(mySystemTime.wSecond))
-        If Date.Compare(dt1, dt2) <> 0 Then
+        If Date.Compare(New Date(dt1.Ticks - dt1.Ticks Mod TimeSpan.TicksPerSecond), dt2) <> 0 Then
             ' Today sets the date and TimeOfDay sets the time, so both are needed to copy dt2
             ' fully.
             DateAndTime.Today = dt2
@@ -382,6 +381,7 @@ Partial Public Class MainForm
             gPathArrayList.Insert(0, gstrDefaultDataPath)
             WriteIni()
         End If
+        myPrefsDlg.Dispose()
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
     End Sub
