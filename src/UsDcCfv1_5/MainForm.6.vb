@@ -284,7 +284,7 @@ Partial Public Class MainForm
                                 ' Log is taken only of positive ratios. Zero or negative ratios,
                                 ' and zero sample points, give absorbance 0.
                                 If DataArray(gnSPCNum, intIndex) > 0 Then
-                                    DataArray(gnSPCNum, intIndex) = CSng(Log(DataArray(gnSPCNum, intIndex)) / 2.306)
+                                    DataArray(gnSPCNum, intIndex) = CSng(Log10(DataArray(gnSPCNum, intIndex)))
                                 Else
                                     DataArray(gnSPCNum, intIndex) = 0
                                 End If
