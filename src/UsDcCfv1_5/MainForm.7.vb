@@ -128,13 +128,13 @@ Partial Public Class MainForm
 
             'now save data point files by appending the index DAT files
             Try
-                sDirName = Path.GetDirectoryName(gAutoSaveFilePath)
+                sDirName = gstrDefaultDataPath
                 ' A series is written only when its setup values are all nonzero. Ratio needs both
                 ' numerator and denominator.
                 If (gIndexVal.RatioNumerator <> 0) And (gIndexVal.RatioDenominator <> 0) Then 'Save the Ratio index scans to disk file
                     myMsgBanner.lblMsgBanner3.Text = "Saving index file Ratio.dat ..."
                     myMsgBanner.Refresh()
-                    ' Space is measured on the folder part of gAutoSaveFilePath.
+                    ' Space is measured on the folder that receives the index files.
                     DiskInfo = StorageCard.GetDiskFreeSpace(sDirName) 'check for enough room for save file, add CR to data length
                     ' The card must keep more than 5000 bytes beyond the estimate. With a
                     ' 6000-byte estimate that means more than 11000 free bytes. Space is checked
