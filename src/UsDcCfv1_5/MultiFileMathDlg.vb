@@ -19,7 +19,8 @@ Public Class MultiFileMathDlg
         myFormSize = Me.Size
         ' Centers over the main form the same way as the banner; non-integer halves are converted
         ' implicitly under Option Strict Off.
-        Me.Location = New System.Drawing.Point(gfrmSize.Width / 2 - myFormSize.Width / 2, gfrmSize.Height / 2 - myFormSize.Height / 2)
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
+        Me.Location = New System.Drawing.Point(gMainForm.Left + gfrmSize.Width / 2 - myFormSize.Width / 2, gMainForm.Top + gfrmSize.Height / 2 - myFormSize.Height / 2)
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         Dim myXloc, myYloc As Integer
         ' Puts the cursor 10 pixels right of and 10 pixels below the OK button's corner.
