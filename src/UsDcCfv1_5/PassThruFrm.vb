@@ -51,6 +51,7 @@ Public Class PassThruFrm
                 e.Cancel = False
                 myPassThruEnabled = False
                 DisablePassThru()
+                gDetectorInited = False
             Else
                 ' Closing is refused and pass-through stays active.
                 e.Cancel = True
