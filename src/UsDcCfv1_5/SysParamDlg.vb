@@ -77,42 +77,42 @@ Public Class SysParamDlg
     Private Sub tbCoefA_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefA.Validating
         ' The parsed value is discarded, and the box keeps the text as typed.
         Try
-            Val(Me.tbCoefA.Text)
+            Double.Parse(Me.tbCoefA.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient A must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
     End Sub
     Private Sub tbCoefB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefB.Validating
         Try
-            Val(Me.tbCoefB.Text)
+            Double.Parse(Me.tbCoefB.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient B must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
     End Sub
     Private Sub tbCoefC_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefC.Validating
         Try
-            Val(Me.tbCoefC.Text)
+            Double.Parse(Me.tbCoefC.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient C must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
     End Sub
     Private Sub tbCoefD_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefD.Validating
         Try
-            Val(Me.tbCoefD.Text)
+            Double.Parse(Me.tbCoefD.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient D must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
     End Sub
     Private Sub tbCoefE_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefE.Validating
         Try
-            Val(Me.tbCoefE.Text)
+            Double.Parse(Me.tbCoefE.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient E must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
     End Sub
     Private Sub tbCoefF_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefF.Validating
         Try
-            Val(Me.tbCoefF.Text)
+            Double.Parse(Me.tbCoefF.Text, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient F must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
