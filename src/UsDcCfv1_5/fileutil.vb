@@ -104,7 +104,10 @@ Module FILEUTIL
                 Next I
                 WaveArray(SPCNum, Pos) = Val(Left(Line, I))
                 I = I + 1
-                Line = Right(Line, Len(Line) - I)
+                Line = Mid(Line, I)
+                Do While Len(Line) > 0 AndAlso Asc(Left(Line, 1)) < 40
+                    Line = Mid(Line, 2)
+                Loop
                 For I = 1 To Len(Line)
                     If Asc(Mid(Line, I, 1)) < 40 Then Exit For
                 Next I
@@ -122,7 +125,10 @@ Module FILEUTIL
                 DataArray(SPCNum, Pos) = TestValue
                 'get the reference value
                 I = I + 1
-                CleanedReference = Right(Line, Len(Line) - I)
+                CleanedReference = Mid(Line, I)
+                Do While Len(CleanedReference) > 0 AndAlso Asc(Left(CleanedReference, 1)) < 40
+                    CleanedReference = Mid(CleanedReference, 2)
+                Loop
                 If CleanedReference = "0. " Then
                     TestValue = 0.0#
                 Else
