@@ -443,7 +443,7 @@ Partial Public Class MainForm
                         ' the dark buffer.
                         Me.dgScanBuffers.CurrentRowIndex = 1
                         gCurrentScanBufferID = 0
-                    ElseIf Me.dgScanBuffers.CurrentRowIndex = gCurrentScanBufferID Then 'single erase
+                    ElseIf Me.dgScanBuffers.CurrentRowIndex = gCurrentScanBufferID AndAlso gCurrentScanBufferID > 0 Then 'single erase
                         'this is the only case where we need to worry about multiple import files
                         'for index plotting
                         gCurrentScanBufferID -= 1
