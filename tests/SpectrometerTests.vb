@@ -106,6 +106,10 @@ Public Class SpectrometerTests
         Assert.Contains("parameters IT=40 SPA=1", log)
         Assert.Contains("scan IT=40 SPA=1", log.Substring(log.LastIndexOf("parameters IT=40 SPA=1")))
         Assert.NotEqual(40, newTime)
+        ' Channel A, the brighter, sets the time: its probe peak times the multiplier reaches the target.
+        Dim target As Double = 65535 * Run(Function() gITLevel) / 100
+        Dim peakA As Double = Spectrometer.DarkLevel + Spectrometer.Illumination * 40
+        Assert.InRange(newTime \ 40, CInt(target / (peakA + 20)), CInt(target / (peakA - 20)))
         Assert.Contains("New integration time of " & newTime / 10 & "ms", SeenText())
     End Sub
 

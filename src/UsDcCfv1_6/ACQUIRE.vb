@@ -57,7 +57,7 @@ Module ACQUIRE
 
     Public Sub CopySpectraType(ByRef SPCSource As Int16, ByRef SPCDest As Int16)
         Dim i As Int16
-        For i = 0 To Spectra(SPCDest).NumPoints - 1
+        For i = 0 To Spectra(SPCSource).NumPoints - 1
             DataArray(SPCDest, i) = DataArray(SPCSource, i)
         Next
 
@@ -133,15 +133,17 @@ Module ACQUIRE
 
     ''' <summary>
     ''' Reads one scan through ReadBytes, then applies averaging, on/off correction and cosmic
-    ''' suppression to temparray in place. Any exception ends the work silently and leaves temparray
+    ''' suppression to temparray in place. Any exception is logged, ends the work and leaves temparray
     ''' as processed so far.
     ''' </summary>
     Public Sub SerialAcquisition(ByRef temparray() As Int32, ByRef CBCount As Int32, ByRef gain As Int16, ByRef gIntegTime As Int32, ByRef NumToAverage As Short)
-        Dim SlopeS As Single, deltaS, i As Short
+        Dim SlopeS As Single, i As Short
+        Dim deltaS As Int32
         Dim OnOff As Single
         Dim onOffcount As Short
         Dim PreviousOnOff As Short
-        Dim SlopeDiffP, SlopeDiffAfterP As Short
+        Dim SlopeDiffAfterP As Short
+        Dim SlopeDiffP As Int32
         Dim onOffwindow As Short
         Dim errstring As String
 
@@ -234,6 +236,8 @@ Module ACQUIRE
             End If
         Catch ex As Exception
             errstring = String.Format("SerialAcq: {0}", ex.Message)
+            DebugLogWriteLine(errstring, ETrace.eBreif)
+            gShowSpectra = False
         End Try
 
     End Sub
@@ -343,6 +347,7 @@ Module ACQUIRE
                     Catch ex As Exception
                         logmsg = String.Format("ReadBytes.FWLoad: error sending S19={0}", Err.Description)
                         DebugLogWriteLine(logmsg, ETrace.eBreif)
+                        gnBadConnection = -1
                     Finally
                         If IsNothing(fsrdr) = False Then
                             fsrdr.Close()
@@ -395,6 +400,8 @@ Module ACQUIRE
                 Buf(0) = &H2
                 SerialPort.Output = Buf
                 gScanBytesReceived = 0
+                gNexBin = 0
+                gNexByte = 0
                 StartTime = DateTime.Now
                 EndTime = StartTime.AddMilliseconds(5000)
                 ' Polls for up to 5 s. The loop stops early once ScanByteRx sets gSerialStatus to
@@ -430,7 +437,7 @@ Module ACQUIRE
             gstrUserMsg = "Error attempting to scan..."
         Finally
             ' Flushed on every path, so the log is written even after a port exception.
-            gswDebugLog.Flush()
+            If Not IsNothing(gswDebugLog) Then gswDebugLog.Flush()
         End Try
     End Sub
 
@@ -587,8 +594,8 @@ Module ACQUIRE
                                 gNexByte = gNexByte + 1
                             Case Else
                                 ' gNexBin and gNexByte are global and persist between calls and
-                                ' between scans. They are cleared only here, when a scan
-                                ' completes.
+                                ' between scans. They are cleared here, when a scan
+                                ' completes, and before each scan request in ReadBytes.
                                 gNexByte = 0
                                 gNexBin = 0
                                 gSerialStatus = eDone
@@ -1031,9 +1038,9 @@ Module ACQUIRE
             End If
             DebugLogWriteLineTS("*************  starting dual channel scan ************", ETrace.eVerbose)
 
+            CAL_Clear()
             buf(0) = 2
             SerialPort.Output = buf
-            CAL_Clear()
             Thread.Sleep(20)
 
             serialstatus = ESerialRspStatus.ePending
@@ -1086,6 +1093,7 @@ Module ACQUIRE
                     SerialPort.Output = buf
                     bunchCount = CShort(bunchCount + 1)
                     If lastErrCount Then
+                        gSerialErrors = 0
                         Thread.Sleep(100)
                         If bunchCount = 16 Then
                             serialstatus = ESerialRspStatus.eError
@@ -1270,17 +1278,20 @@ Module ACQUIRE
             Do
                 Thread.Sleep(2)
                 Monitor.Enter(pComArrayList)
-                barraycount = pComArrayList.Count 'search each array
-                For ix = 0 To barraycount - 1
-                    bArray = CType(pComArrayList(0), Byte())
-                    pComArrayList.RemoveAt(0)
-                    buflen = bArray.Length
-                    ' buflast returns to 0 only on a nak. A full scan of 16*66 = 1056 bytes plus
-                    ' any dropped extras has to fit in the 2001 bytes of arybuf.
-                    Array.Copy(bArray, 0, arybuf, buflast, buflen)
-                    buflast = buflast + buflen
-                Next
-                Monitor.Exit(pComArrayList)
+                Try
+                    barraycount = pComArrayList.Count 'search each array
+                    For ix = 0 To barraycount - 1
+                        bArray = CType(pComArrayList(0), Byte())
+                        pComArrayList.RemoveAt(0)
+                        buflen = bArray.Length
+                        ' buflast returns to 0 only on a nak. A full scan of 16*66 = 1056 bytes plus
+                        ' any dropped extras has to fit in the 2001 bytes of arybuf.
+                        Array.Copy(bArray, 0, arybuf, buflast, buflen)
+                        buflast = buflast + buflen
+                    Next
+                Finally
+                    Monitor.Exit(pComArrayList)
+                End Try
                 'Bunch gathering state machine 
                 If (DateTime.Compare(StartTime, EndTime) > 0) Or gSerialErrors Then
                     ' bunchCount here counts naks since the last good bunch. Two naks are sent,
@@ -1357,8 +1368,8 @@ Module ACQUIRE
         Dim StartTime As DateTime
         Dim fileinfo, fileinfo2 As FileInfo
         Dim MyBanner As New MsgBanner
-        ' gDetectorInited is set before anything is tried. It is cleared at the end only when
-        ' gnBadConnection is -1.
+        ' gDetectorInited is set before anything is tried. It is cleared at the end when
+        ' gnBadConnection is -1 or the init did not complete.
         gDetectorInited = True
         Try
             Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -1500,9 +1511,8 @@ Module ACQUIRE
                         End If
                         CAL_Clear()
                     Next
-                    ' Reading stops only at this exact line, so the file is expected to contain
-                    ' it.
-                    If linein = "S804000000FB" Then Exit Do
+                    ' Reading stops at this exact line, or at the end of the file.
+                    If IsNothing(linein) OrElse linein = "S804000000FB" Then Exit Do
                 Loop
             Catch ex As Exception
                 logmsg = String.Format("Init: error sending master S19={0}", Err.Description)
@@ -1615,7 +1625,7 @@ Module ACQUIRE
                         End If
                         CAL_Clear()
                     Next
-                    If linein = "S804000000FB" Then Exit Do
+                    If IsNothing(linein) OrElse linein = "S804000000FB" Then Exit Do
                 Loop
             Catch ex As Exception
                 logmsg = String.Format("Init: error sending slave S19={0}", Err.Description)
@@ -1668,7 +1678,7 @@ Module ACQUIRE
             MyBanner.Hide()
             MyBanner.Close()
         End Try
-        If gnBadConnection = -1 Then
+        If gnBadConnection = -1 Or answer = False Then
             gDetectorInited = False
             answer = False
         End If
@@ -1804,7 +1814,7 @@ Module ACQUIRE
         Else
             gMainForm.sbMain.Text = "Dark Scan failed!"
             DebugLogWriteLineTS("*** dark scan failed, suggest user restart ***", ETrace.eBreif)
-            gswDebugLog.Flush()
+            If Not IsNothing(gswDebugLog) Then gswDebugLog.Flush()
             MsgBox("Please save unsaved scan buffers then restart Unispec application.", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "UniSpec")
         End If
 
@@ -1936,7 +1946,7 @@ Module ACQUIRE
                     End If
                     gMainForm.sbMain.Text = "SCAN FAILED for buffer ID=" & gCurrentScanBufferID
                     DebugLogWriteLineTS("DoScanProfile: scan failed, attempting to continue", ETrace.eBreif)
-                    gswDebugLog.Flush()
+                    If Not IsNothing(gswDebugLog) Then gswDebugLog.Flush()
                 End If
             End If
         End If
@@ -2083,8 +2093,8 @@ Module ACQUIRE
             If templowval <> temphighval Then
                 CalcIntTimeHigh = CInt(vASE / temphighval)
             End If
-            ' The larger multiplier wins, so the channel with the lower peak sets the time.
-            If CalcIntTimeLow > CalcIntTimeHigh Then
+            ' The smaller multiplier wins, so the channel with the higher peak sets the time.
+            If CalcIntTimeLow < CalcIntTimeHigh Then
                 gIntegTime = CInt(scanINTEGRATIONTIME * CalcIntTimeLow)
             Else
                 gIntegTime = CInt(scanINTEGRATIONTIME * CalcIntTimeHigh)
@@ -2109,7 +2119,7 @@ Module ACQUIRE
             DebugLogWriteLineTS("DoAutoIntegrationTime: func completed", ETrace.eVerbose)
         Else
             DebugLogWriteLineTS("DoAutoIntTime: failed. Having user restart", ETrace.eBreif)
-            gswDebugLog.Flush()
+            If Not IsNothing(gswDebugLog) Then gswDebugLog.Flush()
             MsgBox("Please save unsaved scan buffers, then power cycle UniSpec",
                        MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "UniSpec")
         End If
@@ -2124,7 +2134,7 @@ Module ACQUIRE
         Dim logmsg As String
         Try
             If IsNothing(SerialPortExternal) = False Then
-                RemoveHandler SerialPort.DataReceived, AddressOf PassThru_DataReceivedExternal
+                RemoveHandler SerialPortExternal.DataReceived, AddressOf PassThru_DataReceivedExternal
                 If SerialPortExternal.IsOpen Then
                     SerialPortExternal.Close()
                 End If
@@ -2150,6 +2160,7 @@ Module ACQUIRE
                 End With
                 With SerialPort
                     RemoveHandler .DataReceived, AddressOf SerialPort_DataReceived 'detach
+                    RemoveHandler .DataReceived, AddressOf PassThru_DataReceivedInternal
                     AddHandler .DataReceived, AddressOf PassThru_DataReceivedInternal ' attach
                 End With
             Else
@@ -2349,12 +2360,11 @@ Module ACQUIRE
     End Sub
 
     ''' <summary>
-    ''' A string shorter than five characters, or an empty one, throws on indexing here.
-    ''' GPS_DataReceivedExternal catches it.
+    ''' A string shorter than five characters, or an empty one, is not valid.
     ''' </summary>
     Private Function IsValidNmea(ByVal aStr As String) As Boolean
         Dim answer As Boolean = True
-        If aStr(0) = "$"c Then
+        If aStr.Length >= 5 AndAlso aStr(0) = "$"c Then
             ' This expects a line ending "*hh" plus CR LF, so the '*' sits five characters from
             ' the end. The checksum is the XOR of every character between '$' and '*'. For
             ' example, "$A*41" with CR LF has length 7: the '*' is at 2, the loop covers index 1
