@@ -18,8 +18,9 @@ Public Class BiFileMathDlg
         'Add any initialization after the InitializeComponent() call
         btnMath2Cancel.DialogResult = DialogResult.Cancel
         ' Centres the dialog on gMainForm. For example, a main form 640 wide and this form 554
-        ' wide give a left edge of 320 - 277 = 43.
-        Me.Location = New Point((gMainForm.Size.Width / 2) - (Me.Size.Width / 2), (gMainForm.Size.Height / 2) - (Me.Size.Height / 2))
+        ' wide give a left edge 320 - 277 = 43 pixels right of the main form's left edge.
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New Point(gMainForm.Left + (gMainForm.Size.Width / 2) - (Me.Size.Width / 2), gMainForm.Top + (gMainForm.Size.Height / 2) - (Me.Size.Height / 2))
         Cursor.Current = Cursors.Default
         ' Uses Me.Left and Me.Top, so it must come after the Location is set above. The point is
         ' 10 pixels right of and below the Cancel button.
@@ -129,6 +130,8 @@ Public Class BiFileMathDlg
             End If
 
         End If
+
+        xform.Dispose()
 
     End Sub
 
@@ -305,6 +308,8 @@ Public Class BiFileMathDlg
 
         Dim specName As String, fileName As String
 
+        MyBase.OnLoad(e)
+
         ' Restores the earlier selection. A stored buffer whose file name column is now empty is
         ' dropped back to 0 with a blank name.
         If ourFile1ID = -1 Then
@@ -349,7 +354,7 @@ Public Class BiFileMathDlg
         End If
 
         ' Focus starts on the first buffer spinner so that Enter runs Select.
-        udFirstBuf.Focus()
+        Me.ActiveControl = udFirstBuf
     End Sub
 
     ''' <summary>
