@@ -141,13 +141,12 @@ Module CHART
                     'ABORBANCE -------------------------------
                     ' prevent divide by zero and log of zero
                     If DataArray(aSPCNum, gLowerEle) <> 0 Then
-                        ' Dividing the natural log by 2.306 gives roughly the base-10 log of
-                        ' Ref/Data. A ratio of 10 gives 2.3026 / 2.306, about 0.9985. CalcDraw
-                        ' uses the same divisor, and the two must stay equal.
+                        ' Absorbance is the base-10 log of Ref/Data, so a ratio of 10 gives 1.
+                        ' CalcDraw uses the same formula, and the two must stay equal.
                         tval = RefArray(aSPCNum, gLowerEle) / DataArray(aSPCNum, gLowerEle)
                         rval = RefArray(aSPCNum, gLowerEle) / DataArray(aSPCNum, gLowerEle)
-                        If tval > 0.0 Then tval = Math.Log(tval) / 2.306
-                        If rval > 0.0 Then rval = Math.Log(rval) / 2.306
+                        If tval > 0.0 Then tval = Math.Log10(tval)
+                        If rval > 0.0 Then rval = Math.Log10(rval)
                     Else
                         tval = 0.0
                         rval = 0.0
@@ -156,7 +155,7 @@ Module CHART
                     For LoopIndex = gLowerEle To gUpperEle
                         If DataArray(aSPCNum, LoopIndex) <> 0 Then
                             CheckVal = RefArray(aSPCNum, LoopIndex) / DataArray(aSPCNum, LoopIndex)
-                            If CheckVal > 0.0 Then CheckVal = Math.Log(CheckVal) / 2.306 Else CheckVal = 0.0
+                            If CheckVal > 0.0 Then CheckVal = Math.Log10(CheckVal) Else CheckVal = 0.0
                         Else
                             CheckVal = 0.0
                         End If
@@ -223,8 +222,8 @@ Module CHART
             If Not gAutoScaleOnArray(FormFromSPCNum(aSPCNum)) Then
                 ' Manual limits replace only the grid range. MinY and MaxY below still hold the
                 ' data extremes found above.
-                MinYSv = gManScaleMinYArray(FormFromSPCNum(gnSPCNum))
-                MaxYSv = gManScaleMaxYArray(FormFromSPCNum(gnSPCNum))
+                MinYSv = gManScaleMinYArray(FormFromSPCNum(aSPCNum))
+                MaxYSv = gManScaleMaxYArray(FormFromSPCNum(aSPCNum))
             End If
             If MaxYSv <> MinYSv Then
                 ' YScaleFactor is pixels per Y unit. gGridHeight 200 over a range of 0 to 0.5
@@ -278,7 +277,7 @@ Module CHART
                     Else
                         If DataArray(aSPCNum, ChartX) <> 0 Then
                             Ychan = RefArray(aSPCNum, ChartX) / DataArray(aSPCNum, ChartX)
-                            If Ychan > 0.0 Then Ychan = Math.Log(Ychan) / 2.306 Else Ychan = 0.0
+                            If Ychan > 0.0 Then Ychan = Math.Log10(Ychan) Else Ychan = 0.0
                         Else
                             Ychan = 0.0
                         End If
@@ -374,11 +373,11 @@ Module CHART
             nvPen.Color = SelectColorBySPC(aSPCNum)
 
             'WE INCLUDE BOTH ENDS
-            gEndElement = 247
+            If gEndElement > 247 Then gEndElement = 247
 
-            ' gEndElement was just fixed at 247, so segments always run from gStartElement to
-            ' element 247, whatever window the searches above found. ValY must hold at least 248
-            ' entries, filled by CalcDraw beforehand.
+            ' gEndElement is capped at 247, so segments run from gStartElement to the window end
+            ' found above, or to element 247 if that comes first. ValY must hold entries up to
+            ' gEndElement, filled by CalcDraw beforehand.
             For ChartX = gStartElement To gEndElement - 1
                 aGraphicContext.DrawLine(nvPen, CInt(ChartX * gPixPerElement + gLeftGridPosMinusOffset), ValY(ChartX), CInt((ChartX + 1) * gPixPerElement + gLeftGridPosMinusOffset), ValY(ChartX + 1))
             Next ChartX
