@@ -92,9 +92,10 @@ Public Class EraseBufsDlg
         'Center the dialog in the main GRViewer form
         Dim ParentSize As Size = UsDcCfv1_6.Globals.gMainForm.Size
         Dim DlgSize As Size = Me.Size
-        ' The dialog is centred on the main form's size only, not its position. A parent width of
-        ' 480 and a dialog width of 460 give x 10.
-        Me.Location = New Point(ParentSize.Width / 2 - DlgSize.Width / 2, ParentSize.Height / 2 - DlgSize.Height / 2)
+        ' The dialog is centred on the main form. A parent width of 480 and a dialog width of 460
+        ' give x 10 right of the main form's left edge.
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New Point(gMainForm.Left + ParentSize.Width / 2 - DlgSize.Width / 2, gMainForm.Top + ParentSize.Height / 2 - DlgSize.Height / 2)
         Cursor.Current = Cursors.Default
         ' This must come after InitializeComponent, because the setter checks and focuses a radio
         ' button.
@@ -109,6 +110,7 @@ Public Class EraseBufsDlg
     End Sub
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
     End Sub
 
 End Class
