@@ -46,6 +46,13 @@ Public Class BufferTests
         Run(Sub() gMainForm.miFileRead.PerformClick())
         Assert.Contains("reading file", SeenText())
         Assert.DoesNotContain(Enumerable.Range(0, 20), Function(r) Cell(r, 4) = "junk.spu")
+        ' Columns parted by one tab, not the space and tab this program writes.
+        Dim tabbed As String = WriteSpu("tabbed.spu", Function(i) 300 + i, Function(i) 4000)
+        File.WriteAllText(tabbed, File.ReadAllText(tabbed).Replace(" " & vbTab, vbTab))
+        Dim row As Integer = ReadData(tabbed)
+        Run(Sub() CType(gScanData.GetScansAL()(row), ScansData.ScanObject).CopyToSpectraArrays(1, False))
+        Assert.Equal(305.0F, Run(Function() DataArray(1, 5)))
+        Assert.Equal(4000.0F, Run(Function() RefArray(1, 5)))
     End Sub
 
     <Fact>

@@ -181,7 +181,7 @@ Module FILEUTIL
 
         DebugLogWriteLine("ReadFile: reading " & Spectra(SPCNum).FileName, ETrace.eBreif)
         ' Flushed so this entry is on disk before the read starts.
-        gswDebugLog.Flush()
+        If Not IsNothing(gswDebugLog) Then gswDebugLog.Flush()
 
         Dim sr As StreamReader = Nothing
         Dim myline As String
@@ -207,11 +207,13 @@ Module FILEUTIL
                     If Asc(Mid(myline, k, 1)) < 40 Then Exit For
                 Next k
                 ' Left(myline, k) still includes the separator, which Val ignores. Example: "400.0
-                ' <tab>12.3 <tab>45.6" stops at k = 6 and gives 400. Dropping k + 1 characters
-                ' then leaves "12.3 <tab>45.6".
+                ' <tab>12.3 <tab>45.6" stops at k = 6 and gives 400. Dropping the separators
+                ' after it, one or more, then leaves "12.3 <tab>45.6".
                 WaveArray(SPCNum, i) = Val(Left(myline, k))
-                k = k + 1
-                myline = Right(myline, Len(myline) - k)
+                myline = Mid(myline, k + 1)
+                Do While Len(myline) > 0 AndAlso Asc(Left(myline, 1)) < 40
+                    myline = Mid(myline, 2)
+                Loop
 
                 For k = 1 To Len(myline)
                     If Asc(Mid(myline, k, 1)) < 40 Then Exit For
@@ -227,8 +229,10 @@ Module FILEUTIL
                 DataArray(SPCNum, i) = value
 
 
-                k = k + 1
-                sType = Right(myline, Len(myline) - k)
+                sType = Mid(myline, k + 1)
+                Do While Len(sType) > 0 AndAlso Asc(Left(sType, 1)) < 40
+                    sType = Mid(sType, 2)
+                Loop
                 If sType = "0. " Then
                     value = 0.0
                 Else
@@ -770,7 +774,7 @@ Module FILEUTIL
                             Case "Auto Scan Delay"
                                 gAutoScanDelay = Val(strValue)
                             Case "Auto Save On"
-                                gAutoSaveOn = -1
+                                gAutoSaveOn = Val(strValue)
                             Case "User Supplied Name"
                                 gUserSuppliedName = CShort(Val(strValue))
                             Case "Auto Save Name"
