@@ -49,9 +49,9 @@ Public Class Gps_PT_Frm
                 ComboPort.Items.Add("COM8")
             End Try
 
-            ' If GetSystemPorts returns no ports, index 0 does not exist. The outer catch then
-            ' skips the bar charts and event handlers below.
-            If ComboPort.SelectedIndex = -1 Then
+            ' If GetSystemPorts returns no ports, the port list is left without a selection and
+            ' the bar charts and event handlers below are still set up.
+            If ComboPort.SelectedIndex = -1 AndAlso ComboPort.Items.Count > 0 Then
                 ComboPort.SelectedIndex = 0
             End If
 
@@ -207,13 +207,14 @@ Public Class Gps_PT_Frm
             If ckbxSync.Checked Then
                 Dim tsDiff As TimeSpan = New TimeSpan()
                 Dim dtNow As DateTime = DateAndTime.Now
-                tsDiff = dtNow.TimeOfDay - dtLocal.TimeOfDay
-                ' Minutes is the minutes part (0 to 59) of the span, not its total. The clock is
-                ' set only when that part is 2 to 14 in either direction. Only the time of day is
-                ' compared, never the date.
-                If Math.Abs(tsDiff.Minutes) < 15 AndAlso Math.Abs(tsDiff.Minutes) > 1 Then
-                    ' Setting DateAndTime.TimeOfDay changes the device clock to the GPS time
-                    ' already converted to local.
+                tsDiff = dtNow - dtLocal
+                ' TotalMinutes is the whole span in minutes. The clock is set only when the span
+                ' is more than 1 and less than 15 minutes in either direction. The date is
+                ' compared along with the time of day.
+                If Math.Abs(tsDiff.TotalMinutes) < 15 AndAlso Math.Abs(tsDiff.TotalMinutes) > 1 Then
+                    ' Setting DateAndTime.Today and TimeOfDay changes the device clock to the GPS
+                    ' time already converted to local.
+                    DateAndTime.Today = dtLocal.Date
                     DateAndTime.TimeOfDay = dtLocal
                 End If
             End If
@@ -228,6 +229,7 @@ Public Class Gps_PT_Frm
         Dim x As Integer
         Dim y As Integer
         Dim p As System.Drawing.SolidBrush
+        Dim prnBrush As System.Drawing.SolidBrush
         Dim satG As System.Drawing.Graphics
         Dim vintSat As Integer
         Dim sat As Satellite
@@ -239,6 +241,7 @@ Public Class Gps_PT_Frm
         Try
             satG = SatPicture.CreateGraphics
             p = New System.Drawing.SolidBrush(System.Drawing.Color.White)
+            prnBrush = New System.Drawing.SolidBrush(System.Drawing.Color.White)
             satellites = gMainForm.GpsToolKit1.Satellites
             For vintSat = 0 To satellites.Count - 1
                 ' Only the first SNRBarArray.Count satellites in the collection are plotted or
@@ -274,7 +277,7 @@ Public Class Gps_PT_Frm
                 y = CInt(Math.Cos(((sat.Azimuth.ValueInDegrees) - 180) * Math.PI / 180) * radius + SatPicture.ClientRectangle.Height / 2)
                 satG.FillRectangle(p, x - 5, y - 5, 14, 13)
                 ' The PRN is shown as two digits, so 7 becomes "07". That matches the bar labels.
-                satG.DrawString(sat.PRN.ToString("00"), Me.Font, New System.Drawing.SolidBrush(System.Drawing.Color.White), x - 6, y - 6)
+                satG.DrawString(sat.PRN.ToString("00"), Me.Font, prnBrush, x - 6, y - 6)
                 If Not SNRBarArray.Item(vintSat).Value = siSNR Then
                     SNRBarArray.Item(vintSat).Value = siSNR
                 End If
@@ -293,6 +296,10 @@ Public Class Gps_PT_Frm
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+        Finally
+            If prnBrush IsNot Nothing Then prnBrush.Dispose()
+            If p IsNot Nothing Then p.Dispose()
+            If satG IsNot Nothing Then satG.Dispose()
         End Try
     End Sub
 
@@ -343,6 +350,9 @@ Public Class Gps_PT_Frm
             ' ellipseTop is passed as the margin that DrawSatellites doubles when sizing the plot
             ' radius.
             DrawSatellites(ellipseTop)
+            inBlack.Dispose()
+            inGray.Dispose()
+            satG.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
