@@ -9,9 +9,10 @@ Public Class GraphDlg
 
         Dim X As Drawing.Size = Globals.gMainForm.Size
         Dim MySize As Drawing.Size = MyBase.Size
-        ' The dialog is centred on the main form's size, not its position. For a 640x480 main form
-        ' and a 600x400 dialog, this gives (20, 40).
-        Location = New System.Drawing.Point(CInt(X.Width / 2 - MySize.Width / 2), CInt(X.Height / 2 - MySize.Height / 2))
+        ' The dialog is centred on the main form. For a 640x480 main form at (0, 0) and a 600x400
+        ' dialog, this gives (20, 40).
+        StartPosition = FormStartPosition.Manual
+        Location = New System.Drawing.Point(Globals.gMainForm.Left + CInt(X.Width / 2 - MySize.Width / 2), Globals.gMainForm.Top + CInt(X.Height / 2 - MySize.Height / 2))
         Cursor.Current = Cursors.Default
     End Sub
 
