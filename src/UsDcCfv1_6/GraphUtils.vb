@@ -135,6 +135,8 @@ Module GraphUtils
                 ' results. Codes 0, 1 and 2 add, subtract and multiply. Any other code divides,
                 ' and a zero divisor skips the division. For example, bands 0.8, 0.4, 0.6 and 0.2
                 ' with Op1 = 3, Op3 = 3 and Op2 = 1 give 2 - 3 = -1.
+                nd3 = 0
+                nd4 = 0
                 Select Case gIndexVal.Op1
                     Case 0
                         nd3 = ExperD5 + ExperD6
@@ -709,10 +711,13 @@ Module GraphUtils
             Then
             ' valid command therefore Edit Marker Form can be activated
         Else
+            myPen.Dispose()
+            fontBrush.Dispose()
+            tot.Dispose()
             Exit Sub
         End If
 
-        If Spectra(SPCNum).NumPoints < 2 Then Exit Sub
+        If Spectra(SPCNum).NumPoints < 2 Then myPen.Dispose() : fontBrush.Dispose() : tot.Dispose() : Exit Sub
 
         If zoomon And (SPCNum < 8) Then
             MaxX = gHighWavelength
@@ -778,6 +783,7 @@ Module GraphUtils
             xPos = 10   ' hardcode no mas.
             myPen.Dispose()
             fontBrush.Dispose()
+            tot.Dispose()
             Exit Sub
         End If
 
@@ -812,6 +818,9 @@ Module GraphUtils
                     Spectra(SPCNum).LeftGridPos) / gGridWidth * Wpixels
                 End If
             Case Else
+                myPen.Dispose()
+                fontBrush.Dispose()
+                tot.Dispose()
                 Exit Sub
         End Select
 
@@ -913,6 +922,7 @@ Module GraphUtils
 
         myPen.Dispose()
         fontBrush.Dispose()
+        tot.Dispose()
     End Sub
 
     Public Sub PickForm(ByRef KeyCode As Int16)
