@@ -105,6 +105,7 @@ Public Class IndexSetup
             While lbxBands.Items.Count > 0
                 lbxBands.Items.RemoveAt(0)
             End While
+            gIndexVal.NumBands = 0
             ReDim Preserve gBandStartArray(gIndexVal.NumBands)
             ReDim Preserve gBandEndArray(gIndexVal.NumBands)
         End If
