@@ -241,13 +241,12 @@ Module MATHUTIL
             Next i
             Integral = SubTotal
             BandTemp = gBandStartArray(BandNumber)
-            ' After the For loop, i equals WaveIndexEnd + 1. Both edge corrections therefore
-            ' divide by WaveArray(end+2) - WaveArray(end), and changing the loop changes these
-            ' divisors.
-            Integral = Integral - ((BandTemp - (WaveArray(SPCNum, WaveIndexSt) + WaveArray(SPCNum, WaveIndexSt - 1)) / 2.0) / (WaveArray(SPCNum, i + 1) - WaveArray(SPCNum, i - 1))) * 2.0 * DataArray(SPCNum, WaveIndexSt)
+            ' Each edge correction divides by the full span to the neighbours of its own edge
+            ' point.
+            Integral = Integral - ((BandTemp - (WaveArray(SPCNum, WaveIndexSt) + WaveArray(SPCNum, WaveIndexSt - 1)) / 2.0) / (WaveArray(SPCNum, WaveIndexSt + 1) - WaveArray(SPCNum, WaveIndexSt - 1))) * 2.0 * DataArray(SPCNum, WaveIndexSt)
             ' This removes the part of the last point's cell that lies above the band end, by the
             ' same rule as the start.
-            Integral = Integral - (((WaveArray(SPCNum, WaveIndexEnd) + WaveArray(SPCNum, WaveIndexEnd + 1)) / 2.0 - gBandEndArray(BandNumber)) / (WaveArray(SPCNum, i + 1) - WaveArray(SPCNum, i - 1))) * 2.0 * DataArray(SPCNum, WaveIndexEnd)
+            Integral = Integral - (((WaveArray(SPCNum, WaveIndexEnd) + WaveArray(SPCNum, WaveIndexEnd + 1)) / 2.0 - gBandEndArray(BandNumber)) / (WaveArray(SPCNum, WaveIndexEnd + 1) - WaveArray(SPCNum, WaveIndexEnd - 1))) * 2.0 * DataArray(SPCNum, WaveIndexEnd)
             NumPoints = CShort(WaveIndexEnd - WaveIndexSt + 1)
             If NumPoints > 0 Then
                 AverageVal = SubTotal / NumPoints
@@ -607,7 +606,7 @@ Module MATHUTIL
 
         '.....Do we need to calc error bars?
         If gShowStdError Then
-            For index = 0 To Spectra(Slot2).NumPoints
+            For index = 0 To Spectra(Slot2).NumPoints - 1
                 ' Deviation treats gFilesToAverage as the sample count, so that count must equal
                 ' the number of scans averaged. Any unfilled rows would count as zeros.
                 curInterval = Deviation(index, XBarArray, gFilesToAverage)
@@ -1026,6 +1025,10 @@ Module MATHUTIL
         '*****************************************************************
         '.....if binned to interpolated then interpolate result
         Dim mChARange As String
+        Dim origData(247) As Single
+        For k As Short = 0 To 247
+            origData(k) = DataArray(aSPC, k)
+        Next k
         For i As Short = 0 To 247
             ' Points outside the channel B range keep their existing value. The clamps below still
             ' apply to them.
@@ -1055,8 +1058,8 @@ Module MATHUTIL
                     'calc interpolated data pt
                     DataArray(aSPC, i) = (gChAWaves(i) - gChBWaves(pixel)) _
                                        / (gChBWaves(pixel + 1) - gChBWaves(pixel)) _
-                                       * (DataArray(aSPC, pixel + 1) - DataArray(aSPC, pixel)) _
-                                       + DataArray(aSPC, pixel)
+                                       * (origData(pixel + 1) - origData(pixel)) _
+                                       + origData(pixel)
                 End If
             End If
             ' The clamps apply to all 248 points. Values below 0.1 become 0 and values above 65534
