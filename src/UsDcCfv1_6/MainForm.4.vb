@@ -163,9 +163,10 @@ Partial Public Class MainForm
             desiredTime = New DateTime(CurrentSystemtime.wYear, CurrentSystemtime.wMonth, _
                                        CurrentSystemtime.wDay, CurrentSystemtime.wHour, _
                                        CurrentSystemtime.wMinute, CurrentSystemtime.wSecond)
-            ' The .NET clock is compared with the OS local time, which has no milliseconds. On any
-            ' mismatch, the date and time are set from the OS values and both are logged.
-            If (CurrentTime <> desiredTime) Then
+            ' The .NET clock is compared with the OS local time at whole seconds, as the OS time has
+            ' no milliseconds. On any mismatch, the date and time are set from the OS values and both
+            ' are logged.
+            If (New DateTime(CurrentTime.Ticks - CurrentTime.Ticks Mod TimeSpan.TicksPerSecond) <> desiredTime) Then
                 Today = desiredTime
                 TimeOfDay = desiredTime
                 FILEUTIL.DebugLogWriteLineTS("Reset clock from " & CurrentTime.ToString & " to " & desiredTime.ToString, ETrace.eNone)
@@ -463,11 +464,13 @@ Partial Public Class MainForm
             gstrDefaultDataPath = Path.GetDirectoryName(prefs.udDefaultDataDirectory.Text)
             gstrDefaultDataFilename = Path.GetFileName(prefs.udDefaultDataDirectory.Text)
             ' The chosen directory goes to the front of the list shown in the dialog next time.
+            gPathArrayList.Remove(gstrDefaultDataPath)
             gPathArrayList.Insert(0, gstrDefaultDataPath)
 
             ' Preferences are written to the ini file only when the dialog ends with OK.
             WriteIni()
         End If
+        prefs.Dispose()
 
         ' return cursor to default
         Cursor.Current = Cursors.Default
@@ -488,7 +491,7 @@ Partial Public Class MainForm
         Dim msg As String
 
         ' flush the log to the disk so we have most recent data on SD storage card
-        gswDebugLog.Flush()
+        If Not IsNothing(gswDebugLog) Then gswDebugLog.Flush()
         ' in case of non call due to hardware freeze or wait for status, save log
         msg = "CAUTION: if you have important scans which have not been saved, please do so "
         msg = msg & "before initializing detectors.  If you start initializing, and the process "
