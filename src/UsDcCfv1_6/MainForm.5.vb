@@ -40,12 +40,12 @@ Partial Public Class MainForm
 
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         With sysParamDialog
-            .tbCoefA.Text = gCoeffA.ToString    ' float coefficients
-            .tbCoefB.Text = gCoeffB.ToString
-            .tbCoefC.Text = gCoeffC.ToString
-            .tbCoefD.Text = gCoeffD.ToString
-            .tbCoefE.Text = gCoeffE.ToString
-            .tbCoefF.Text = gCoeffF.ToString
+            .tbCoefA.Text = gCoeffA.ToString(System.Globalization.CultureInfo.InvariantCulture)    ' float coefficients
+            .tbCoefB.Text = gCoeffB.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            .tbCoefC.Text = gCoeffC.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            .tbCoefD.Text = gCoeffD.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            .tbCoefE.Text = gCoeffE.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            .tbCoefF.Text = gCoeffF.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
 
             Try
