@@ -123,6 +123,11 @@ Public Class BufferTests
             If Cell(r, 2) = "No" Then Run(Sub() Click(gMainForm.btnToggleGraph))
         Next
         Assert.Equal(8, Enumerable.Range(0, 20).Count(Function(r) Cell(r, 2) = "Yes"))
+        ' Row 1 went off for row 9; graphed again, it stays on and the lowest other row goes off.
+        SelectRow(1)
+        Run(Sub() Click(gMainForm.btnToggleGraph))
+        Assert.Equal("Yes", Cell(1, 2))
+        Assert.Equal("No", Cell(2, 2))
     End Sub
 
     <Fact>

@@ -246,15 +246,14 @@ Partial Public Class MainForm
                     linestring = dgScanBuffers.Item(checked, 2).ToString()
                     If (linestring = "Yes") Then
                         checkedCount += 1
-                        If (lastIndexNumber = -1) Then
+                        If (lastIndexNumber = -1) And checked <> c.RowNumber Then
                             ' record first index to uncheck
                             lastIndexNumber = checked
                         End If
                         ' deselect lastindex number when we are going over our checked limit
                         If (checkedCount > 8) Then
-                            ' When a 9th row would be graphed, the lowest-indexed "Yes" row is
-                            ' turned off. This can be the row that was just turned on, if no other
-                            ' "Yes" row comes before it.
+                            ' When a 9th row would be graphed, the lowest-indexed "Yes" row other
+                            ' than the one just turned on is turned off.
                             dgScanBuffers.Item(lastIndexNumber, 2) = "No"
                             Exit For
                         End If

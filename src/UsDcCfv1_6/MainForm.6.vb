@@ -96,9 +96,9 @@ Partial Public Class MainForm
                 Else
                     If gMainForm.dgScanBuffers(i, 2).ToString = "Yes" Then
                         numOn += 1
-                        ' This keeps the first, lowest-indexed "Yes" row, not the most recent one,
+                        ' This keeps the first, lowest-indexed "Yes" row other than aBufID,
                         ' so that is the row switched off when a ninth is found.
-                        If lastYesIndx = -1 Then
+                        If lastYesIndx = -1 And i <> aBufID Then
                             lastYesIndx = i
                         End If
                         'is more than 8, turn last off
@@ -267,8 +267,8 @@ Partial Public Class MainForm
                         If DataArray(gnSPCNum, i) Then
                             DataArray(gnSPCNum, i) = DataArray(10, i) / DataArray(gnSPCNum, i)
                             If DataArray(gnSPCNum, i) > 0 Then
-                                ' The natural log is divided by 2.306 before the value is stored.
-                                DataArray(gnSPCNum, i) = CSng(Math.Log(DataArray(gnSPCNum, i)) / 2.306)
+                                ' The base-10 log is stored.
+                                DataArray(gnSPCNum, i) = CSng(Math.Log10(DataArray(gnSPCNum, i)))
                             Else
                                 DataArray(gnSPCNum, i) = 0
                             End If
