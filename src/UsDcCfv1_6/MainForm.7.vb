@@ -111,9 +111,9 @@ Partial Public Class MainForm
 
             'spectra are saved as .dat files in the default directory
             Try
-                ' Free space is measured on the folder of the last auto-saved file. The index
-                ' files themselves go to gstrDefaultDataPath.
-                mydirectory = Path.GetDirectoryName(gAutoSaveFilePath)
+                ' Free space is measured on gstrDefaultDataPath, where the index files
+                ' themselves go.
+                mydirectory = gstrDefaultDataPath
 
                 ' An index file is written only when all of its settings are nonzero. A zero value
                 ' means that index is not set up.
