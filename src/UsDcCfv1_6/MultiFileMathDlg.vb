@@ -12,11 +12,12 @@ Public Class MultiFileMathDlg
         'Add any initialization after the InitializeComponent() call
         btnMFileCancel.DialogResult = DialogResult.Cancel
         Dim formsize As Size
-        ' Same centring as the banner, using the main form's size and not its position.
+        ' Centred over the main form, using its size and its position.
         Dim screensize As Size = Globals.gMainForm.Size
         formsize = Me.Size
         'set location of form on screen
-        Me.Location = New Point((screensize.Width / 2) - (formsize.Width / 2), (screensize.Height / 2) - (formsize.Height / 2))
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New Point(Globals.gMainForm.Left + (screensize.Width / 2) - (formsize.Width / 2), Globals.gMainForm.Top + (screensize.Height / 2) - (formsize.Height / 2))
         Cursor.Current = Cursors.Default
         ' Screen point 10 pixels right of the OK button's left edge and 10 below its bottom, from
         ' form plus button offsets.
@@ -81,7 +82,8 @@ Public Class MultiFileMathDlg
         Me.DialogResult = DialogResult.OK
     End Sub
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
-        udMFilesBufID.Focus()
+        MyBase.OnLoad(e)
+        Me.ActiveControl = udMFilesBufID
     End Sub
     Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
         Dim keyascii As Integer = Asc(e.KeyChar)
