@@ -68,14 +68,17 @@ Public Class PrefsDlg
     End Sub
 
     ''' <summary>
-    ''' Focusing a radio button here also raises its GotFocus handler. That enables or disables the
-    ''' AutoScan interval to match the saved scan-button mode.
+    ''' Focusing a radio button before the form is visible may not raise its GotFocus handler, so
+    ''' the AutoScan interval is enabled or disabled here to match the saved scan-button mode.
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
         If gScanButtonTogglesAuto = True Then
             rbAutoScan.Focus()
+            Me.udAutoScanInterval.Enabled = True
         Else
             rbOneScan.Focus()
+            Me.udAutoScanInterval.Enabled = False
         End If
     End Sub
 
