@@ -16,9 +16,10 @@ Public Class SysParamDlg
 
         Dim mainFormSize As Size = Globals.gMainForm.Size
         Dim dialogSize As Size = Me.Size
-        ' Only the main form's size is used, not its position. Example: main 240x320 and dialog
-        ' 200x180 give location (20, 70).
-        Me.Location = New Point(CInt((mainFormSize.Width / 2) - (dialogSize.Width / 2)), CInt((mainFormSize.Height / 2) - (dialogSize.Height / 2)))
+        ' Centred on the main form. Example: main 240x320 at (0, 0) and dialog 200x180 give
+        ' location (20, 70).
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New Point(Globals.gMainForm.Left + CInt((mainFormSize.Width / 2) - (dialogSize.Width / 2)), Globals.gMainForm.Top + CInt((mainFormSize.Height / 2) - (dialogSize.Height / 2)))
         Cursor.Current = Cursors.Default
         ' Must follow the Location assignment, since Left and Top are read here. The pointer lands
         ' 10 pixels past the OK button's left edge and 10 below its bottom.
@@ -74,9 +75,9 @@ Public Class SysParamDlg
 
     Private Sub tbCoefA_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefA.Validating
         Try
-            ' Val reads only the leading numeric part and returns 0 when there is none, e.g.
-            ' "1.5x" gives 1.5. e.Cancel is never set, so focus always moves on.
-            Dim tmpVal As Double = Val(tbCoefA.Text)
+            ' Double.Parse throws when the text is not a number, e.g. "1.5x", so the warning is
+            ' shown. e.Cancel is not set, so focus still moves on and Cancel still closes.
+            Dim tmpVal As Double = Double.Parse(tbCoefA.Text, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient A must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -84,7 +85,7 @@ Public Class SysParamDlg
 
     Private Sub tbCoefB_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefB.Validating
         Try
-            Dim tmpVal As Double = Val(tbCoefB.Text)
+            Dim tmpVal As Double = Double.Parse(tbCoefB.Text, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient B must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -92,7 +93,7 @@ Public Class SysParamDlg
 
     Private Sub tbCoefC_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefC.Validating
         Try
-            Dim tmpVal As Double = Val(tbCoefC.Text)
+            Dim tmpVal As Double = Double.Parse(tbCoefC.Text, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient C must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -100,7 +101,7 @@ Public Class SysParamDlg
 
     Private Sub tbCoefD_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefD.Validating
         Try
-            Dim tmpVal As Double = Val(tbCoefD.Text)
+            Dim tmpVal As Double = Double.Parse(tbCoefD.Text, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient D must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -108,7 +109,7 @@ Public Class SysParamDlg
 
     Private Sub tbCoefE_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefE.Validating
         Try
-            Dim tmpVal As Double = Val(tbCoefE.Text)
+            Dim tmpVal As Double = Double.Parse(tbCoefE.Text, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient E must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
@@ -116,7 +117,7 @@ Public Class SysParamDlg
 
     Private Sub tbCoefF_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbCoefF.Validating
         Try
-            Dim tmpVal As Double = Val(tbCoefF.Text)
+            Dim tmpVal As Double = Double.Parse(tbCoefF.Text, System.Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             MsgBox("Coefficient F must be a number.", MsgBoxStyle.Exclamation, "UniSpec")
         End Try
