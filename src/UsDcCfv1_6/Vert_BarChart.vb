@@ -45,7 +45,7 @@ Public Class VertBar
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim g As Graphics = e.Graphics
-        Dim r As Rectangle = e.ClipRectangle
+        Dim r As Rectangle = Me.ClientRectangle
         If Value > 0 Then
             Dim iBarHeight As Integer
             ' VB "/" divides as Double and the result is rounded to Integer. Value 50 with Height
@@ -57,7 +57,7 @@ Public Class VertBar
             r.Y = Me.Height - iBarHeight
 
             ' paint bar 
-            e.Graphics.FillRegion(brush, New Region(r))
+            e.Graphics.FillRectangle(brush, r)
 
             ' cleanup
             brush.Dispose()
