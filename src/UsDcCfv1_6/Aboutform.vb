@@ -21,10 +21,11 @@ Friend Class Aboutform
         lblAppName.Text = "UniSpec Dual Channel NETCF"
         lblAppVersion.Text = "1.6"
         lblCopyright.Text = "2009"
-        ' Centres using only the sizes of both forms. For example, a 640 wide main form and a 464
-        ' wide dialog give x = 88.
-        Me.Location = New Point(CInt((gMainForm.Size.Width / 2) - (Me.Size.Width / 2)), _
-                                CInt((gMainForm.Size.Height / 2) - (Me.Size.Height / 2)))
+        ' Centres on the main form. For example, a 640 wide main form and a 464 wide dialog give
+        ' x = 88 right of the main form's left edge.
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New Point(gMainForm.Left + CInt((gMainForm.Size.Width / 2) - (Me.Size.Width / 2)), _
+                                gMainForm.Top + CInt((gMainForm.Size.Height / 2) - (Me.Size.Height / 2)))
         System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
 
         ' Runs after Location is set, because the pointer position is built from Me.Left and

@@ -16,7 +16,8 @@ Public Class SaveAllBufsDlg
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-        Me.Location = New System.Drawing.Point((gMainForm.Size.Width / 2) - (Me.Size.Width / 2), (gMainForm.Size.Height / 2) - (Me.Size.Height / 2))
+        Me.StartPosition = FormStartPosition.Manual
+        Me.Location = New System.Drawing.Point(gMainForm.Left + (gMainForm.Size.Width / 2) - (Me.Size.Width / 2), gMainForm.Top + (gMainForm.Size.Height / 2) - (Me.Size.Height / 2))
 
         tbxFilePrefix.Focus()
 
