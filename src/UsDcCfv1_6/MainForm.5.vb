@@ -520,7 +520,7 @@ Partial Public Class MainForm
                         gCurrentScanBufferID = 0
                     Else
                         ' only one is erased
-                        If dgScanBuffers.CurrentRowIndex = (gCurrentScanBufferID) Then
+                        If dgScanBuffers.CurrentRowIndex = (gCurrentScanBufferID) AndAlso gCurrentScanBufferID > 0 Then
                             gCurrentScanBufferID = CType(gCurrentScanBufferID - 1, Short)
                             dgScanBuffers.CurrentRowIndex -= 1
                         End If
