@@ -57,22 +57,22 @@ Public Class EraseBufsDlg
             ' Cases run 0, 1, 3, 2. Case 2 sets eAuto without checking any button, and any other
             ' value leaves the mode unchanged.
             Select Case Value
-                Case 0  '@@ eAll-By Buffer Erase Mode=Erase Ignore save user.
+                Case UsDcCfv1_6.Globals.EEraseBuffersMode.eAll  '@@ eAll-By Buffer Erase Mode=Erase Ignore save user.
                     'eAll
                     myEraseMode = UsDcCfv1_6.Globals.EEraseBuffersMode.eAll
                     rbEraseAll.Checked = True
                     rbEraseAll.Focus()
-                Case 1  '@@ eVerify-By Buffer Erase Mode=Erase Save First.
+                Case UsDcCfv1_6.Globals.EEraseBuffersMode.eVerify  '@@ eVerify-By Buffer Erase Mode=Erase Save First.
                     'eVerify
                     myEraseMode = UsDcCfv1_6.Globals.EEraseBuffersMode.eVerify
                     rbUserSave.Checked = True
                     rbUserSave.Focus()
-                Case 3  '@@ eOne-Erase current buffer
+                Case UsDcCfv1_6.Globals.EEraseBuffersMode.eOne  '@@ eOne-Erase current buffer
                     'eOne
                     myEraseMode = UsDcCfv1_6.Globals.EEraseBuffersMode.eOne
                     rbOneBuffer.Checked = True
                     rbOneBuffer.Focus()
-                Case 2
+                Case UsDcCfv1_6.Globals.EEraseBuffersMode.eAuto
                     'eAuto
                     myEraseMode = UsDcCfv1_6.Globals.EEraseBuffersMode.eAuto
             End Select
@@ -99,7 +99,7 @@ Public Class EraseBufsDlg
         Cursor.Current = Cursors.Default
         ' This must come after InitializeComponent, because the setter checks and focuses a radio
         ' button.
-        Me.pEraseMode = 1
+        Me.pEraseMode = UsDcCfv1_6.Globals.EEraseBuffersMode.eVerify
         btnEBufsOK.DialogResult = System.Windows.Forms.DialogResult.OK
         btnEBufsCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         ' The point is 10 pixels past the OK button's left and bottom edges, offset by the form's

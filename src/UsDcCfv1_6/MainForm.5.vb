@@ -492,7 +492,7 @@ Partial Public Class MainForm
             ' Mode 0 gets an extra "Are you sure?" because EraseBuffers skips the
             ' save-before-erase prompt in mode 0. Other modes go ahead and prompt per buffer
             ' there.
-            If (gEraseBuffersMode = 0) Then
+            If (gEraseBuffersMode = EEraseBuffersMode.eAll) Then
                 System.Windows.Forms.Cursor.Current = Cursors.Default
                 darkstr = "Are you sure?"
 
@@ -505,7 +505,7 @@ Partial Public Class MainForm
             End If
             If Erase1Scan Then
                 gRefreshIndices = True
-                If Not EraseBuffers(CType(gEraseBuffersMode, Integer)) Then
+                If Not EraseBuffers(gEraseBuffersMode) Then
                     gSoundPlayer.Play()
                     MsgBox("Not all buffers erased. Please check buffer table.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical, "UniSpec")
                 Else 'data erased
@@ -515,7 +515,7 @@ Partial Public Class MainForm
                     ' After a multi-buffer erase, the selection and last-buffer counter are reset.
                     ' In mode 3 they step back one row only when the erased row was the last
                     ' filled buffer.
-                    If gEraseBuffersMode <> 3 Then
+                    If gEraseBuffersMode <> EEraseBuffersMode.eOne Then
                         dgScanBuffers.CurrentRowIndex = 1
                         gCurrentScanBufferID = 0
                     Else
@@ -549,7 +549,7 @@ Partial Public Class MainForm
 
         scansAL = gScanData.GetScansAL()
 
-        If (aMode = 3) Then
+        If (aMode = EEraseBuffersMode.eOne) Then
             ' erase only current buffer
             If dgScanBuffers.Item(dgScanBuffers.CurrentRowIndex, 3).ToString <> "" Then
                 scanObject = CType(scansAL.Item(dgScanBuffers.CurrentRowIndex), ScansData.ScanObject)
@@ -574,7 +574,7 @@ Partial Public Class MainForm
                 scanObject = CType(scansAL.Item(i), ScansData.ScanObject)
                 If dgScanBuffers.Item(i, 3).ToString <> "" Then
                     ' erase all the filled buffers
-                    If (dgScanBuffers.Item(i, 4).ToString = "") And (aMode <> 0) Then
+                    If (dgScanBuffers.Item(i, 4).ToString = "") And (aMode <> EEraseBuffersMode.eAll) Then
 
                         strmsg = "Do you wish to save buffer ID=" & CStr(i) & "  " & dgScanBuffers.Item(i, 3).ToString
                         strmsg = strmsg & " to a file before erasing data?"
