@@ -1799,7 +1799,7 @@ Module ACQUIRE
                 End If
             Next
             'Switch tab to show scan chart
-            gMainForm.tcMain.SelectedIndex = 1
+            gMainForm.tcMain.SelectedIndex = eTabs.eGraph1
             'First refresh of chart puts dark into ChartAllArray altered in ChartDataArrays
             gMainForm.pbScanChart.Refresh()
             If CDbl(scanobject.mypBattery) < 6.2 Then 'Low battery warning
@@ -1924,7 +1924,7 @@ Module ACQUIRE
 
                         gMainForm.pbScanChart.Refresh()
                         'Switch tab to show scan chart
-                        gMainForm.tcMain.SelectedIndex = 1
+                        gMainForm.tcMain.SelectedIndex = eTabs.eGraph1
                     End If
 
                     If gTransmitScan Then

@@ -281,7 +281,7 @@ Partial Public Class MainForm
         End If
 
         ' The chart is only redrawn when tab 1 is showing.
-        If (tcMain.SelectedIndex = 1) Then
+        If (tcMain.SelectedIndex = eTabs.eGraph1) Then
             ' graph them off buffers
             pbScanChart.Refresh()
         End If
@@ -339,14 +339,14 @@ Partial Public Class MainForm
 
             Case 1 ' Scan Button
                 ' A scan or dark scan started from tab 2 or 3 switches to tab 0 first.
-                If (tcMain.SelectedIndex = 2) Or (tcMain.SelectedIndex = 3) Then
-                    tcMain.SelectedIndex = 0
+                If (tcMain.SelectedIndex = eTabs.eKin) Or (tcMain.SelectedIndex = eTabs.eGraph2) Then
+                    tcMain.SelectedIndex = eTabs.eMainTab
                 End If
                 DoScanProfile(True) ' allow cancel
 
             Case 2  'collect dark
-                If (tcMain.SelectedIndex = 2) Or (tcMain.SelectedIndex = 3) Then
-                    tcMain.SelectedIndex = 0
+                If (tcMain.SelectedIndex = eTabs.eKin) Or (tcMain.SelectedIndex = eTabs.eGraph2) Then
+                    tcMain.SelectedIndex = eTabs.eMainTab
                 End If
                 DarkScan() 'does not allow cancel
 
@@ -479,8 +479,8 @@ Partial Public Class MainForm
 #End Region ' Methods
 
     Private Sub miExecuteScan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miExecuteScan.Click
-        If (tcMain.SelectedIndex = 2) Or (tcMain.SelectedIndex = 3) Then
-            tcMain.SelectedIndex = 0
+        If (tcMain.SelectedIndex = eTabs.eKin) Or (tcMain.SelectedIndex = eTabs.eGraph2) Then
+            tcMain.SelectedIndex = eTabs.eMainTab
         End If
         DoScanProfile(True) ' allow cancel
     End Sub

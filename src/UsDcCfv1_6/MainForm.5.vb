@@ -157,7 +157,7 @@ Partial Public Class MainForm
                 If gDarkCorrectionOn <> oldDarkCorrection Or gBinInterpolate <> oldBinInterp Then
                     ' Tabs 2 and 3 show indices. If one is visible, rebuild now. Otherwise set
                     ' gRefreshIndices so tcMain_SelectedIndexChanged rebuilds on the next visit.
-                    If tcMain.SelectedIndex > 1 Then
+                    If tcMain.SelectedIndex > eTabs.eGraph1 Then
                         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                         BuildKineticsTable()
                         Me.pbKineticsChart.Refresh()
@@ -316,14 +316,14 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub miViewScanGraphs_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miViewScanGraphs.Click
-        gMainForm.tcMain.SelectedIndex = 1
+        gMainForm.tcMain.SelectedIndex = eTabs.eGraph1
         System.Windows.Forms.Cursor.Current = Cursors.Default
 
     End Sub
 
     Private Sub miViewScanBuffers_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miViewScanBuffers.Click
 
-        gMainForm.tcMain.SelectedIndex = 0
+        gMainForm.tcMain.SelectedIndex = eTabs.eMainTab
 
         System.Windows.Forms.Cursor.Current = Cursors.Default
 
@@ -368,33 +368,33 @@ Partial Public Class MainForm
 
             Case Keys.D2
                 ' shortcut to Auto Scan
-                If (tcMain.SelectedIndex = 2) Or (tcMain.SelectedIndex = 3) Then  ' make scan data view if an index view was chosen
-                    tcMain.SelectedIndex = 0
+                If (tcMain.SelectedIndex = eTabs.eKin) Or (tcMain.SelectedIndex = eTabs.eGraph2) Then  ' make scan data view if an index view was chosen
+                    tcMain.SelectedIndex = eTabs.eMainTab
                 End If
                 DoScanProfile(True)
 
             Case Keys.D3
                 ' shortcut to Execute Dark
-                If (tcMain.SelectedIndex = 2) Or (tcMain.SelectedIndex = 3) Then  ' make scan data view if an index view was chosen
-                    tcMain.SelectedIndex = 0
+                If (tcMain.SelectedIndex = eTabs.eKin) Or (tcMain.SelectedIndex = eTabs.eGraph2) Then  ' make scan data view if an index view was chosen
+                    tcMain.SelectedIndex = eTabs.eMainTab
                 End If
                 DarkScan()
 
             Case Keys.D4
                 ' shortcut to view scan buffer table
-                tcMain.SelectedIndex = 0
+                tcMain.SelectedIndex = eTabs.eMainTab
 
             Case Keys.D5
                 ' shortcut to view scan buffers chart
-                tcMain.SelectedIndex = 1
+                tcMain.SelectedIndex = eTabs.eGraph1
 
             Case Keys.D6
                 ' shortcut to view index buffer table
-                tcMain.SelectedIndex = 2
+                tcMain.SelectedIndex = eTabs.eKin
 
             Case Keys.D7
                 ' shortcut to view index buffers chart
-                tcMain.SelectedIndex = 3
+                tcMain.SelectedIndex = eTabs.eGraph2
 
             Case Keys.D8
                 ' shortcut for Toggle Graph options
@@ -675,8 +675,8 @@ Partial Public Class MainForm
 
     Private Sub miExecuteDark_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miExecuteDark.Click
 
-        If (tcMain.SelectedIndex = 2) Or (tcMain.SelectedIndex = 3) Then  ' make scan data view if an index view was chosen
-            tcMain.SelectedIndex = 0
+        If (tcMain.SelectedIndex = eTabs.eKin) Or (tcMain.SelectedIndex = eTabs.eGraph2) Then  ' make scan data view if an index view was chosen
+            tcMain.SelectedIndex = eTabs.eMainTab
         End If
         DarkScan()
 
@@ -686,14 +686,14 @@ Partial Public Class MainForm
 
     Private Sub miViewIndexBuffers_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewIndexBuffers.Click
 
-        tcMain.SelectedIndex = 2
+        tcMain.SelectedIndex = eTabs.eKin
 
         System.Windows.Forms.Cursor.Current = Cursors.Default
     End Sub
 
     Private Sub miViewIndexGraphs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miViewIndexGraphs.Click
 
-        tcMain.SelectedIndex = 3
+        tcMain.SelectedIndex = eTabs.eGraph2
 
         System.Windows.Forms.Cursor.Current = Cursors.Default
     End Sub

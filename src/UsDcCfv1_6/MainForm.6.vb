@@ -110,7 +110,7 @@ Partial Public Class MainForm
                 End If
             Next i
             gMainForm.pbScanChart.Refresh()
-            gMainForm.tcMain.SelectedIndex = 1
+            gMainForm.tcMain.SelectedIndex = eTabs.eGraph1
         End If
 
     End Sub
@@ -346,7 +346,7 @@ Partial Public Class MainForm
         If gIndicesSetup.ShowDialog = DialogResult.OK Then
             ' The table is rebuilt now only when its tab is showing. Otherwise the flag defers the
             ' rebuild to the next time the tab is entered.
-            If tcMain.SelectedIndex >= 2 Then
+            If tcMain.SelectedIndex >= eTabs.eKin Then
                 'need to build the table and graph it
                 BuildKineticsTable()
                 pbKineticsChart.Refresh()
@@ -360,7 +360,7 @@ Partial Public Class MainForm
     Private Sub btnIndexSetup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnIndexSetup.Click
         Dim gIndicesSetup As New IndexSetup()
         If gIndicesSetup.ShowDialog = DialogResult.OK Then
-            If tcMain.SelectedIndex = 2 Then
+            If tcMain.SelectedIndex = eTabs.eKin Then
                 'need to build the table and graph it
                 BuildKineticsTable()
             Else
