@@ -128,7 +128,7 @@ Module Globals
         eFWBaud9600
         eFWBaud19200
     End Enum
-    ' Tab indexes of tcMain, in the order MainForm.3.vb adds the pages.
+    ' Tab indexes of tcMain, in the order MainForm.Designer.vb adds the pages.
     Public Enum eTabs
         eMainTab = 0
         eGraph1 = 1
