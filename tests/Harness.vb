@@ -12,6 +12,7 @@ Public Module Harness
     Private ReadOnly myHandled As New HashSet(Of Form)
     Private myThread As Thread
     Private myReady As Boolean
+    Private myOpened As Form
 
     Public ReadOnly Property AppDir() As String
         Get
@@ -40,10 +41,13 @@ Public Module Harness
     ''' <summary>Opens a modal dialog of type T through the action, and returns the dialog while it stays open.</summary>
     Public Function OpenDialog(Of T As Form)(ByVal action As Action) As T
         Dim shown As T = Nothing
-        WaitUntil(Function() Run(Function() Application.OpenForms.Cast(Of Form)().All(Function(f) f Is gMainForm OrElse Not f.Visible)))
+        ' A closed dialog leaves OpenForms before its ShowDialog returns; until then it cannot be shown again.
+        WaitUntil(Function() Run(Function() Application.OpenForms.Cast(Of Form)().All(Function(f) f Is gMainForm OrElse Not f.Visible) AndAlso
+                                            (myOpened Is Nothing OrElse Not myOpened.Modal)))
         Answer(Of T)(Sub(d) shown = d)
         gMainForm.BeginInvoke(action)
         WaitUntil(Function() shown IsNot Nothing)
+        myOpened = shown
         Return shown
     End Function
 
