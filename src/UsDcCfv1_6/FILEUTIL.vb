@@ -129,6 +129,17 @@ Module FILEUTIL
         ' 65-90 A-Z 48-57 0-9 95 _ 36 $ 126 ~ 46 .
         '47 / 58 :
     End Function
+
+    ''' <summary>
+    ''' Drops the column separators (any character below code 40) at the start of aText, one or
+    ''' more, as ReadFile counts them.
+    ''' </summary>
+    Private Function DropSeparators(ByVal aText As String) As String
+        Do While Len(aText) > 0 AndAlso Asc(Left(aText, 1)) < 40
+            aText = Mid(aText, 2)
+        Loop
+        Return aText
+    End Function
     '-------------------------------------------------------------------
     ' Method ReadFile
     ' Return ValueType
@@ -210,10 +221,7 @@ Module FILEUTIL
                 ' <tab>12.3 <tab>45.6" stops at k = 6 and gives 400. Dropping the separators
                 ' after it, one or more, then leaves "12.3 <tab>45.6".
                 WaveArray(SPCNum, i) = Val(Left(myline, k))
-                myline = Mid(myline, k + 1)
-                Do While Len(myline) > 0 AndAlso Asc(Left(myline, 1)) < 40
-                    myline = Mid(myline, 2)
-                Loop
+                myline = DropSeparators(Mid(myline, k + 1))
 
                 For k = 1 To Len(myline)
                     If Asc(Mid(myline, k, 1)) < 40 Then Exit For
@@ -229,10 +237,7 @@ Module FILEUTIL
                 DataArray(SPCNum, i) = value
 
 
-                sType = Mid(myline, k + 1)
-                Do While Len(sType) > 0 AndAlso Asc(Left(sType, 1)) < 40
-                    sType = Mid(sType, 2)
-                Loop
+                sType = DropSeparators(Mid(myline, k + 1))
                 If sType = "0. " Then
                     value = 0.0
                 Else
