@@ -1067,8 +1067,8 @@ Module ACQUIRE
     End Function
 
     ''' <summary>
-    ''' Sends a 40 ms, single-scan setting, then picks and sends an integration time. The caller's
-    ''' averaging count is restored.
+    ''' Sends a 40 ms, single-scan setting, takes a probe scan with it, then picks and sends an
+    ''' integration time. The caller's averaging count is restored.
     ''' </summary>
     Public Sub AutoSetIntegration()
         Dim favgToUse As Single
@@ -1085,6 +1085,17 @@ Module ACQUIRE
             End If
             If (gBeepOn) Then
                 gSoundPlayer.Play()
+            End If
+            ' A 40 ms probe scan gives the factor that brings its brighter peak to gITLevel percent
+            ' of 65535. A failed probe leaves it at 0.
+            Dim probe As New ScansData.ScanObject(CStr(2000), "Data", Nothing, Nothing, CShort(0), CShort(0), CSng(0), CSng(0), CSng(0.0), CSng(0), CSng(0), CSng(0))
+            If CAL_AckScanX(probe.m_RawBytes, gScanTimeoutMs) Then
+                probe.CopyToSpectraArrays(20, False)
+                Dim peak As Double = 1
+                For k As Integer = 0 To Spectra(20).NumPoints - 1
+                    peak = Math.Max(peak, Math.Max(DataArray(10, k), DataArray(20, k)))
+                Next k
+                favgToUse = CSng(65535 * (gITLevel / 100) / peak)
             End If
             gIntegTime = CInt(40 * favgToUse)
             ' Rounds down to whole 100 ms steps. For example, 4567 becomes 4500, and anything

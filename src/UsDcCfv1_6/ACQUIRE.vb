@@ -858,6 +858,17 @@ Module ACQUIRE
             End If
             If gBeepOn Then gSoundPlayer.Play()
             'estimates
+            ' A 40 ms probe scan gives the estimate: the factor that brings its brighter peak to
+            ' gITLevel percent of 65535, as in DoAutoIntegrationTime. A failed probe leaves it at 0.
+            Dim probe As ScansData.ScanObject = New ScansData.ScanObject(2000, "Data", Nothing, Nothing, 0, 0, 0, 0, 0, 0, 0, 0)
+            If CAL_AckScanX(probe.m_RawBytes, gScanTimeoutMs) Then
+                probe.CopyToSpectraArrays(20, False)
+                Dim peak As Double = 1
+                For ix As Integer = 0 To Spectra(20).NumPoints - 1
+                    peak = Math.Max(peak, Math.Max(DataArray(10, ix), DataArray(20, ix)))
+                Next
+                counti = CSng(65535 * (gITLevel / 100) / peak)
+            End If
             gIntegTime = CInt(40 * counti)
             ' Rounds down to a multiple of 100 ms. For example, 1234 becomes 1200.
             gIntegTime = Int((gIntegTime) / 100) * 100
